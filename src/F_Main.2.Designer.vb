@@ -1,0 +1,56 @@
+Partial Class F_Main
+    Inherits gssComponents.Forms.gssXtraForm
+
+    Friend WithEvents BarManager1 As DevExpress.XtraBars.BarManager
+    Friend WithEvents tglSort As DevExpress.XtraBars.BarToggleSwitchItem
+    Friend WithEvents barDockControlTop As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlBottom As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlLeft As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents cmdExpandAll As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents cmdCollapseAll As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents cmdShowDifferences As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents chkShowDifferences As DevExpress.XtraBars.BarToggleSwitchItem
+    Friend WithEvents mnuRightClick As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents RibbonStatusBar As DevExpress.XtraBars.Ribbon.RibbonStatusBar
+    Friend WithEvents pnlHeader As gssComponents.Controls.gssShadowPanel
+    Friend WithEvents cmdReport As gssComponents.Controls.gssPictureButton
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents lblTitle As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblDetail As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents pnlContentContainer As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlMainContainer As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlContentScroll As DevExpress.XtraEditors.XtraScrollableControl
+    Friend WithEvents pnlSplitMain As DevExpress.XtraEditors.SplitContainerControl
+    Friend WithEvents treeListBOM As gssTreeList
+    Friend WithEvents pnlHeaderBOMContainer As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlColumnHeaderBOM As gssComponents.Controls.gssPanel
+    Friend WithEvents cmdGo As gssComponents.Controls.gssPictureButton
+    Friend WithEvents cboBOM As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents treeListWO As gssTreeList
+    Friend WithEvents RepositoryItemToggleSwitch2 As DevExpress.XtraEditors.Repository.RepositoryItemToggleSwitch
+    Friend WithEvents pnlHeaderWOContainer As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlColumnHeaderWO As gssComponents.Controls.gssPanel
+    Friend WithEvents cboWO As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents pnlKey As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlKeyContent As gssComponents.Controls.gssPanel
+    Friend WithEvents cmdCloseKey As gssComponents.Controls.gssPictureButton
+    Friend WithEvents LabelControl11 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl9 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PictureBox5 As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox6 As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox7 As System.Windows.Forms.PictureBox
+    Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PictureBox4 As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox3 As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox2 As System.Windows.Forms.PictureBox
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblKey2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblKey1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DefaultLookAndFeel1 As DevExpress.LookAndFeel.DefaultLookAndFeel
+    Friend WithEvents pnlBOMHeaderSelectContainer As System.Windows.Forms.Panel
+End Class

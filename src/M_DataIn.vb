@@ -1,0 +1,3 @@
+Partial Class M_DataIn
+
+End Class
