@@ -973,7 +973,7 @@ Public Class BOM
         _dtHLinesBOM = GetHLineTable()
         _dtOLinesBOM = GetOLineTable()
 
-        Dim fromData As String = File2String(filePath, Nothing)
+        Dim fromData As String = File2String(filePath)
         ' Lines split on CR LF. Lines not starting with H or O, including blank ones, are ignored.
         Dim aLines As String() = Split(fromData, Environment.NewLine)
 

@@ -128,7 +128,7 @@ Optional ExpandToFill As Boolean = False)
     ''' Returns the DatabaseField passed as BOMField; this is Nothing when that optional argument
     ''' was omitted.
     ''' </summary>
-    Public ReadOnly Property jo As DatabaseField
+    Public ReadOnly Property DatabaseField As DatabaseField
         Get
             Return Me._bomField
         End Get

@@ -49,7 +49,7 @@ Public Module BOMFields
                                         New DatabaseSelectPair("SUFFIX", BOMHelper.FieldCols.Suffix, "000"), _
                                         New DatabaseSelectPair("SEQ", BOMHelper.FieldCols.Sequence)}), , DevExpress.Utils.FormatType.Numeric, "000000"))
             'The sequence description
-            Fields.Add(BOMHelper.FieldCols.Description, New BOMField(BOMHelper.FieldCols.Description, "Description", GetType(String), "", , Fields.Count, BOMField.VisibilityOption.Both, True, False, True, New DatabaseField("JOB_OPERATIONS", "DESCRIPTION", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("JOB", BOMHelper.FieldCols.Job), _
+            Fields.Add(BOMHelper.FieldCols.Description, New BOMField(BOMHelper.FieldCols.Description, "Description", GetType(String), "", False, Fields.Count, BOMField.VisibilityOption.Both, True, False, True, New DatabaseField("JOB_OPERATIONS", "DESCRIPTION", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("JOB", BOMHelper.FieldCols.Job), _
                                         New DatabaseSelectPair("SUFFIX", BOMHelper.FieldCols.Suffix, "000"), _
                                         New DatabaseSelectPair("SEQ", BOMHelper.FieldCols.Sequence)}), 30, , , True))
             'LMO, looking for the 'M' to do a purchase order
@@ -66,10 +66,10 @@ Public Module BOMFields
                                         New DatabaseSelectPair("PART", BOMHelper.FieldCols.PartNo), _
                                         New DatabaseSelectPair("LOCATION", BOMHelper.FieldCols.Location)}), 2))
             'Source, used to set the purchase order lines
-            Fields.Add(BOMHelper.FieldCols.Source, New BOMField(BOMHelper.FieldCols.Source, "Src", GetType(String), "", , Fields.Count, BOMField.VisibilityOption.Both, True, False, True, New DatabaseField("INVENTORY_MST2", "Code_Source", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("PART", BOMHelper.FieldCols.PartNo), _
+            Fields.Add(BOMHelper.FieldCols.Source, New BOMField(BOMHelper.FieldCols.Source, "Src", GetType(String), "", False, Fields.Count, BOMField.VisibilityOption.Both, True, False, True, New DatabaseField("INVENTORY_MST2", "Code_Source", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("PART", BOMHelper.FieldCols.PartNo), _
                                         New DatabaseSelectPair("LOCATION", BOMHelper.FieldCols.Location)}), 1, DevExpress.Utils.FormatType.Custom, "SOURCE"))
             'Due date, for linking BOM headers to wo headers
-            Fields.Add(BOMHelper.FieldCols.DateDue, New BOMField(BOMHelper.FieldCols.DateDue, "Due", GetType(DateTime), New DateTime, , Fields.Count, BOMField.VisibilityOption.Neither, True, False, False, Nothing))
+            Fields.Add(BOMHelper.FieldCols.DateDue, New BOMField(BOMHelper.FieldCols.DateDue, "Due", GetType(DateTime), New DateTime, False, Fields.Count, BOMField.VisibilityOption.Neither, True, False, False, Nothing))
             'Status, calculated field
             '   0 -> Nothing made
             '   1 -> Some or all purchase order lines exist
@@ -79,11 +79,11 @@ Public Module BOMFields
                                         New DatabaseSelectPair("Suffix", BOMHelper.FieldCols.Suffix, "000"), _
                                         New DatabaseSelectPair("Seq", BOMHelper.FieldCols.Sequence, "000000")}, False, True), 6))
             'PO, purchase order number the line is ordered on
-            Fields.Add(BOMHelper.FieldCols.PO, New BOMField(BOMHelper.FieldCols.PO, "PO", GetType(String), "", , Fields.Count, BOMField.VisibilityOption.WO, False, False, False, New DatabaseField("PO_LINES", "PURCHASE_ORDER", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("Job", BOMHelper.FieldCols.Job), _
+            Fields.Add(BOMHelper.FieldCols.PO, New BOMField(BOMHelper.FieldCols.PO, "PO", GetType(String), "", False, Fields.Count, BOMField.VisibilityOption.WO, False, False, False, New DatabaseField("PO_LINES", "PURCHASE_ORDER", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("Job", BOMHelper.FieldCols.Job), _
                                         New DatabaseSelectPair("Suffix", BOMHelper.FieldCols.Suffix, "000"), _
                                         New DatabaseSelectPair("Sequence", BOMHelper.FieldCols.Sequence, "000000")}), 6))
             'LineType, representing that this is the header. Serves no viewable purpose
-            Fields.Add(BOMHelper.FieldCols.LineType, New BOMField(BOMHelper.FieldCols.LineType, "HO", GetType(String), "H", , Fields.Count, BOMField.VisibilityOption.Neither, False, False, False, Nothing, 1))
+            Fields.Add(BOMHelper.FieldCols.LineType, New BOMField(BOMHelper.FieldCols.LineType, "HO", GetType(String), "H", False, Fields.Count, BOMField.VisibilityOption.Neither, False, False, False, Nothing, 1))
         Catch ex As Exception
             'Something really went wrong
         End Try

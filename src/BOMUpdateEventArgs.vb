@@ -26,9 +26,10 @@ Public Class BOMUpdateEventArgs
     End Sub
 
     ''' <summary>
-    ''' Min, Max and Value each default to -1 when omitted, not 0.
+    ''' Min, Max and Value each default to -1 when omitted, not 0. Without ProgressVisible the
+    ''' progress bar shows, running continuously.
     ''' </summary>
-    Public Sub New(LoadingTitle As String, LoadingDetail As String, ProgressVisible As Boolean, Optional ProgressMode As gssComponents.Controls.gssProgressBar.ProgressModes = gssComponents.Controls.gssProgressBar.ProgressModes.Continuous, Optional Min As Integer = -1, Optional Max As Integer = -1, Optional Value As Integer = -1)
+    Public Sub New(LoadingTitle As String, LoadingDetail As String, Optional ProgressVisible As Boolean = True, Optional ProgressMode As gssComponents.Controls.gssProgressBar.ProgressModes = gssComponents.Controls.gssProgressBar.ProgressModes.Continuous, Optional Min As Integer = -1, Optional Max As Integer = -1, Optional Value As Integer = -1)
         Me.Title = LoadingTitle
         Me.Detail = LoadingDetail
         Me.ShowProgress = ProgressVisible

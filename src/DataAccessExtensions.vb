@@ -9,6 +9,7 @@ Imports BOM_WO_Compare.M_VBHelper
 Module DataAccessExtensions
 
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub Delete(ByRef connection As gsDataAccess, selectQuery As String)
 
         Dim da As DbDataAdapter
@@ -42,6 +43,7 @@ Module DataAccessExtensions
     ''' da is ByRef, so an adapter created here is handed back to the caller, who can reuse it
     ''' in Update.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetDataSet(ByRef connection As gsDataAccess, selectQuery As String, Optional ByRef da As DataAdapter = Nothing) As DataSet
 
         If da Is Nothing Then
@@ -57,6 +59,7 @@ Module DataAccessExtensions
     ''' </summary>
     ''' <param name="ds">The dataset to extract from</param>
     ''' <returns>The first table or nothing if no table exists</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Table(ByRef ds As DataSet) As DataTable
 
         If ds.Tables.Count > 0 Then
@@ -74,6 +77,7 @@ Module DataAccessExtensions
     ''' <param name="connection">Connection to use</param>
     ''' <param name="da">Adapter being used.  If Nothing, one is taken from the connection</param>
     ''' <returns>True if successful</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Update(ByRef ds As DataSet, connection As gsDataAccess, da As DbDataAdapter) As Boolean
 
         If da Is Nothing Then
@@ -106,6 +110,7 @@ Module DataAccessExtensions
     ''' <param name="ds">Dataset being used, we expect a first table of its tables</param>
     ''' <param name="PrimaryKeyCols">Collection of primary key columns</param>
     ''' <returns>True if successful, false otherwise</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function SetUpdateDeleteCommand(ByVal da As DbDataAdapter, ByVal ds As DataSet, ByVal PrimaryKeyCols As DataColumn()) As Boolean
 
         Dim UpdateCMD As String

@@ -52,13 +52,6 @@ Partial Public Class F_Main
 
     Private FolderDownloads As New Guid("374DE290-123F-4565-9164-39C4925E467B")
 
-    Private Enum AccessLevel
-        NotSet
-        AccessDenied
-        AccessAllowed
-        AccessLimited
-    End Enum
-
     Private _userAccessPurch As AccessLevel = AccessLevel.NotSet
     Private _userAccessJob As AccessLevel = AccessLevel.NotSet
 
@@ -194,8 +187,6 @@ Partial Public Class F_Main
 
     End Sub
 
-    Private Delegate Sub BOMUpdate_Del(sender As Object, e As BOMUpdateEventArgs)
-
     Private Sub BOMUpdate(sender As Object, e As BOMUpdateEventArgs) Handles BOM.Update
         'This is called when we get an update on our asynchronous BOM load
         If Me.pnlLoading.InvokeRequired Then
@@ -322,8 +313,6 @@ Partial Public Class F_Main
             LoadBOMWO(DirectCast(cboBOM.SelectedItem, BOMItem).Part, DirectCast(cboWO.SelectedItem, BOMItem).Quantity, DirectCast(cboWO.SelectedItem, BOMItem).Job, DirectCast(cboWO.SelectedItem, BOMItem).Suffix, DirectCast(cboWO.SelectedItem, BOMItem).DateDue)
         End If
     End Sub
-
-    Private Declare Function SHGetKnownFolderPath Lib "shell32.dll" (ByRef rfid As Guid, ByVal dwFlags As UInt32, ByVal hToken As IntPtr, ByRef ppszPath As StringBuilder) As Integer
 
     Private Function GetDownloadFolder() As String
 

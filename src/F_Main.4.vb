@@ -78,8 +78,8 @@ Partial Public Class F_Main
     End Function
 
     Private Sub SetMenuItems()
-        hSysMenu = GetSystemMenu(Handle, False)
         Try
+            hSysMenu = GetSystemMenu(Handle, False)
             ' 2048 is MF_SEPARATOR and 0 is MF_STRING. The IDs 5555 and 5556 must match the ones
             ' tested in WndProc.
             AppendMenu(hSysMenu, 2048, 0, String.Empty)

@@ -44,10 +44,10 @@ Partial Public Class F_Main
     Private Async Sub treeListWO_DoubleClick(sender As Object, e As MouseEventArgs) Handles treeListWO.DoubleClick
         Dim hi = CType(sender.CalcHitInfo(_lastMousePoint), DevExpress.XtraTreeList.TreeListHitInfo)
         If hi.HitInfoType = DevExpress.XtraTreeList.HitInfoType.Cell Then
-            Dim item = BOM.Nodes(hi.Node("NodeID"))
+            Dim item = BOM(hi.Node("NodeID"))
 
             ' POWO and Status cells open the purchase order. Any other cell opens the job.
-            If hi.Column.Name = "POWO" OrElse hi.Column.Name = "Status" Then
+            If hi.Column.Name = "POWO" OrElse hi.Column.Name = "StatusWO" Then
 
                 ' Rights are looked up only on the first purchasing click. The result is kept in
                 ' _userAccessPurch for later clicks.
@@ -112,6 +112,14 @@ Partial Public Class F_Main
             End If
         End If
     End Sub
+
+    Private Function LaunchPOForItem(item As BOMNode) As Boolean
+        Return LaunchPurchasingAsync(item.PropertiesWO(BOMHelper.FieldCols.PO))
+    End Function
+
+    Private Function LaunchJobForItem(item As BOMNode) As Boolean
+        Return LaunchJobAsync(item.PropertiesWO(BOMHelper.FieldCols.Job), item.PropertiesWO(BOMHelper.FieldCols.Suffix))
+    End Function
 
     Private Async Sub cmdFullReport_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdFullReport.ItemClick
         Dim Notice As New gssPopupMessage("BOM to WO Compare", Colors.Colors.MenuTileBlue, Icons.gssIcons.IconImage.PurchaseOrderNew, True)

@@ -44,8 +44,8 @@ Partial Public Class F_Main
     ''' As WithEvents fields, assigning a new instance unhooks the Handles-clause handlers from the
     ''' old object and hooks them to the new one. Setting Nothing unhooks them.
     ''' </summary>
-    Private WithEvents BOM As BOM
-    Private WithEvents TreeFormatter As TreeListFormatter
+    Friend WithEvents BOM As BOM
+    Friend WithEvents TreeFormatter As TreeListFormatter
     Private _qtySelectedWO As Double
 
 #Region "Load Stuff"

@@ -94,6 +94,8 @@ Friend Class F_MainHelper
     ''' </summary>
     Private Sub settingsChanged(sender As Control, e As EventArgs)
         Select Case sender.Name
+            Case "chkLockScroll"
+                My.Settings.lockScrolls = CType(sender, ToggleSwitch).IsOn
             Case "chkKey"
                 My.Settings.showKey = CType(sender, ToggleSwitch).IsOn
             Case "chkHeaders"

@@ -24,7 +24,7 @@ Module M_BIR
         If rpt.ReportID = -1 Then Return False
         Return LaunchReport(rpt, params)
     End Function
-    Friend Function LaunchReportByFilename(ReportFileName As String, BIRunID As Long, params As IEnumerable(Of BIParam)) As Boolean
+    Friend Function LaunchReportByFilename(ReportFileName As String, BIRunID As Long, ParamArray params As BIParam()) As Boolean
         Dim rpt As RptObj = GetReportByFilename(ReportFileName)
         If rpt.ReportID = -1 Then Return False
         Return LaunchReport(rpt, params)

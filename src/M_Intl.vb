@@ -109,7 +109,7 @@ Module M_Intl
         Dim iMax As Long = -1
 
         ReDim uT(0)
-        sAll = M_VBHelper.Split(M_FILEIO.File2String(sFile, Nothing), vbCrLf)
+        sAll = M_VBHelper.Split(M_FILEIO.File2String(sFile), vbCrLf)
         iLines = UBound(sAll)
         ' One slot per line plus a spare, since entries start at index 1.
         ReDim uT(iLines + 1)

@@ -1116,6 +1116,11 @@ Public Module M_Logging
 #End Region
 
     End Class
+    Partial Public Class LogLine
+        Public Property Log As Log
+        Private items As Dictionary(Of LogLineParameter, Object)
+    End Class
+
     ''' <summary>
     ''' Describes one column of the log lines: its name, value type and grouped flag, written as a
     ''' "10" record.

@@ -66,12 +66,12 @@ Public Module M_LoggingHelper
         '-- User Application Log Parameters --
 
         '-- Add Program specific parameters --
-        objLog.Parameters.Add("Description", LogDataType.Text, False, Nothing)
-        objLog.Parameters.Add("Sub", LogDataType.Text, False, Nothing)
-        objLog.Parameters.Add("Last Action", LogDataType.Text, False, Nothing)
-        objLog.Parameters.Add("Module", LogDataType.Text, False, Nothing)
-        objLog.Parameters.Add("LineNo", LogDataType.Numeric, False, Nothing)
-        objLog.Parameters.Add("Exception", LogDataType.Text, False, Nothing)
+        objLog.Parameters.Add("Description", LogDataType.StringValue, False, Nothing)
+        objLog.Parameters.Add("Sub", LogDataType.StringValue, False, Nothing)
+        objLog.Parameters.Add("Last Action", LogDataType.StringValue, False, Nothing)
+        objLog.Parameters.Add("Module", LogDataType.StringValue, False, Nothing)
+        objLog.Parameters.Add("LineNo", LogDataType.IntegerValue, False, Nothing)
+        objLog.Parameters.Add("Exception", LogDataType.StringValue, False, Nothing)
 
     End Sub
 
@@ -711,7 +711,7 @@ Public Module M_LoggingHelper
 
         Dim intRelaunchVal As Integer = 0
 
-        Dim fileContents As String = File2String(launchFilePath, Nothing) 'read in the launchfile
+        Dim fileContents As String = File2String(launchFilePath) 'read in the launchfile
 
         If (Not String.IsNullOrWhiteSpace(fileContents)) Then
             ' Takes the digits that follow "DEBUG::" at the start of any line, ignoring case, and
@@ -760,7 +760,7 @@ Public Module M_LoggingHelper
             filePath = GetDebugLevelFilepath("")
         End If
         If (FileExists(filePath, Nothing)) Then
-            Dim fileContents As String = File2String(filePath, Nothing) 'read in the debug file
+            Dim fileContents As String = File2String(filePath) 'read in the debug file
 
             If (Not String.IsNullOrWhiteSpace(fileContents)) Then
 

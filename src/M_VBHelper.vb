@@ -945,7 +945,7 @@ Public Module M_VBHelper
     ''' <param name="value">string value to convert</param>
     ''' <returns>String of hexadecimal values</returns>
     ''' <remarks>Empty or null input is returned as empty string</remarks>
-    Public Function StringToEncodedHexString(ByVal value As String, Optional encoding As Text.Encoding = Nothing) As String
+    Public Function StringToEncodedHexString(ByVal value As String, Optional encoding As System.Text.Encoding = Nothing) As String
         Dim encodedHex As String = ""
 
         ' Whitespace-only text counts as empty and gives "", so it does not survive a round trip.
@@ -965,7 +965,7 @@ Public Module M_VBHelper
     ''' <param name="encoding">[Optional] Encoding to apply; Default: System.Text.Unicode()</param>
     ''' <returns>byte array produced by converting string to bytes using encoding</returns>
     ''' <remarks>0 length byte array indicates an empty input string</remarks>
-    Public Function DecodedStringToByteArray(ByVal value As String, Optional encoding As Text.Encoding = Nothing) As Byte()
+    Public Function DecodedStringToByteArray(ByVal value As String, Optional encoding As System.Text.Encoding = Nothing) As Byte()
         Dim bytes As Byte() = New Byte(-1) {}
         ' Passing Nothing selects UTF-16 little-endian.
         If (encoding Is Nothing) Then encoding = New UnicodeEncoding()
@@ -987,7 +987,7 @@ Public Module M_VBHelper
     ''' <param name="hexLength">Minimum number of characters per hex number per grouping; Minimum: 2 </param>
     ''' <returns>string converted from hex string representing bytes of text</returns>
     ''' <remarks>Set <paramref name="hexLength"/> to length of a single original pre-encoded character</remarks>
-    Public Function EncodedHexStringToString(ByVal value As String, Optional encoding As Text.Encoding = Nothing, Optional hexLength As Integer = 2) As String
+    Public Function EncodedHexStringToString(ByVal value As String, Optional encoding As System.Text.Encoding = Nothing, Optional hexLength As Integer = 2) As String
         Dim Decoded As String = ""
 
         If (value IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(value)) Then
@@ -1004,7 +1004,7 @@ Public Module M_VBHelper
     ''' <param name="encoding">[Optional] Encoding to use during conversion; Default: System.Text.Unicode()</param>
     ''' <returns>String of converted bytes (empty string for empty input)</returns>
     ''' <remarks></remarks>
-    Public Function ByteArrayToDecodedString(ByVal bytes As Byte(), Optional encoding As Text.Encoding = Nothing) As String
+    Public Function ByteArrayToDecodedString(ByVal bytes As Byte(), Optional encoding As System.Text.Encoding = Nothing) As String
         Dim value As String = ""
         If (encoding Is Nothing) Then encoding = New UnicodeEncoding()
 

@@ -120,9 +120,9 @@ dwProcessId As Integer) As IntPtr
         Dim bProceed As Boolean = True
 
         Dim sPOMode = "V" ' default to view mode
-        ' None and Unknown return the NO_ACCESS marker before any file or process is made. Edit
+        ' None and NotSet return the NO_ACCESS marker before any file or process is made. Edit
         ' maps to "O". Every other level stays at "V".
-        If AccessLevel = F_Main.AccessLevel.None OrElse AccessLevel = F_Main.AccessLevel.Unknown Then
+        If AccessLevel = F_Main.AccessLevel.None OrElse AccessLevel = F_Main.AccessLevel.NotSet Then
             Return "NO_ACCESS"
         Else
             If AccessLevel = F_Main.AccessLevel.Edit Then
@@ -169,7 +169,7 @@ dwProcessId As Integer) As IntPtr
         Dim bProceed As Boolean = True
 
         Dim sPOMode = "V" 'we don't let WRUNUserAccess go below View
-        If accessLevel = F_Main.AccessLevel.None OrElse accessLevel = F_Main.AccessLevel.Unknown Then
+        If accessLevel = F_Main.AccessLevel.None OrElse accessLevel = F_Main.AccessLevel.NotSet Then
             Return "NO_ACCESS"
         Else
             If accessLevel = F_Main.AccessLevel.Edit Then

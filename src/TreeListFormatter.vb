@@ -109,7 +109,7 @@ Public Class TreeListFormatter
     ''' Depth-first pre-order: each parent comes before its children, and roots come in tree
     ''' order. An empty tree gives an empty list.
     ''' </summary>
-    Default Private ReadOnly Property AllNodes(tree As TreeList, Optional beginNode As TreeListNode = Nothing) As List(Of TreeListNode)
+    Private ReadOnly Property AllNodes(tree As TreeList, Optional beginNode As TreeListNode = Nothing) As List(Of TreeListNode)
         Get
             Dim lForReturn As New List(Of TreeListNode)
             If beginNode Is Nothing Then
@@ -146,9 +146,9 @@ Public Class TreeListFormatter
             _form.pnlColumnHeaderWO.Location = New System.Drawing.Point(_tree1.TreeLevelWidth, 0)
             Dim d As New Dictionary(Of gssPanel, gssTreeList)
             Dim iHeaderHt As Integer = If(My.Settings.showColumns, iHeaderHtExpanded, iHeaderHtCollapsed)
-            ' Only columns_hierarchy fills d, so other layouts get no header labels.
+            ' Only the BOM tree's layout fills d, so other layouts get no header labels.
             Select Case _tree1.TreeLayout
-                Case BOMLayouts.Layouts.columns_hierarchy
+                Case BOMLayouts.Layouts.DualDetailBOM
                     d.Add(_form.pnlColumnHeaderWO, _tree2) 'Key=Panel, Value=TreeList
                     d.Add(_form.pnlColumnHeaderBOM, _tree1)
                     _form.pnlSplitMain.PanelVisibility = SplitPanelVisibility.Both
@@ -349,7 +349,7 @@ Public Class TreeListFormatter
         For iCounter As Integer = 0 To lNodesBOM.Count - 1
             ' The lookup uses _tree2's NodeID. Because the trees are paired by position, index
             ' i applies to both lists.
-            If _bom.Items(lNodesBOM(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
+            If _bom.Node(lNodesBOM(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
         Next
 
         _tree1.CollapseAll()
@@ -391,14 +391,14 @@ Public Class TreeListFormatter
             ' With showDifferences off, every row counts as changed. With MaterialOnly off,
             ' every row counts as material.
             If My.Settings.showDifferences Then
-                If _bom.Items(lNodesBOM(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
+                If _bom.Node(lNodesBOM(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
             Else
                 lChangedIndex.Add(iCounter)
             End If
 
             If My.Settings.MaterialOnly Then
                 ' An LMO value of "m", in any case, marks a material row.
-                If _bom.Items(lNodesBOM(iCounter)("NodeID")).PropertiesPreferred(BOMHelper.FieldCols.LMO).ToString.ToLower = "m" Then
+                If _bom.Node(lNodesBOM(iCounter)("NodeID")).PropertiesPreferred(BOMHelper.FieldCols.LMO).ToString.ToLower = "m" Then
                     lMaterialIndex.Add(iCounter)
                 End If
             Else

@@ -409,8 +409,8 @@ Public Class gsDataAccess
             If uApp.DefaultCoCode <> coCode AndAlso daConC IsNot Nothing AndAlso useGivenCoCode Then
                 Dim dt As DataTable = daConC.GetData("Select PUSER, PPASS from COMPANIES where CoCode='" & Replace(coCode, "'", "''") & "' and PUSER is not null and PPASS is not null and PUSER <> '' and PPASS <> ''")
                 If dt.Rows.Count > 0 Then
-                    Me.User = DecryptString(dt(0)("PUSER"))  'Getting PPASS from GLOBALCOMMON.COMPANIES base on CoCode.
-                    Me.Password = DecryptString(dt(0)("PPASS"))
+                    Me.User = DecryptString(dt.Rows(0)("PUSER"))  'Getting PPASS from GLOBALCOMMON.COMPANIES base on CoCode.
+                    Me.Password = DecryptString(dt.Rows(0)("PPASS"))
                 ElseIf Environment.GetEnvironmentVariable("EPPUSER") <> "" Then
                     Me.User = DecryptString(Environment.GetEnvironmentVariable("EPPUSER"))
                     Me.Password = DecryptString(Environment.GetEnvironmentVariable("EPPPASS"))
