@@ -1114,8 +1114,8 @@ Public Class BOM
                 "select QTY_ONHAND, BIN from INVENTORY_MSTR where PART='" & partRevSeq.PartRev(BOMNode.Source.Preferred)?.Replace("'", "''") &
                 "' and LOCATION='" & partRevSeq.Location(BOMNode.Source.Preferred)?.Replace("'", "''") & "'")
             If ds2.Table.Rows.Count > 0 Then
-                row("OnHand") = ds2.Table(0)("QTY_ONHAND")
-                row("Bin") = ds2.Table(0)("BIN")
+                row("OnHand") = ds2.Table.Rows(0)("QTY_ONHAND")
+                row("Bin") = ds2.Table.Rows(0)("BIN")
             End If
 
             If partRevSeq.PropertiesWO IsNot Nothing Then

@@ -208,7 +208,7 @@ Module M_Main
 
         'Get debug level from launch file
         Dim DebugLevelFromLF, DebugLevel As Integer
-        DebugLevelFromLF = GetDebugLevelFromLaunchFile(launchFileString)
+        DebugLevelFromLF = GetDebugLevelFromLaunchFile(GetLaunchFilePath)
         Dim DebugLevelFilePath As String = GetDebugLevelFilepath("")
         DebugLevel = GetDebugLevel(DebugLevelFromLF, DebugLevelFilePath)
 
