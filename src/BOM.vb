@@ -220,7 +220,7 @@ Public Class BOM
     ''' AttachChildren needs the nodes. LoadWOData needs _dtHLinesBOM and _parentNode. AssociateWO
     ''' needs the children already attached. Returns True or throws.
     ''' </summary>
-    Public Function Initialize(ByVal BOMPartRev As String, ByVal Quantity As Integer, ByVal WO As String, ByVal WOSfx As String, ByVal DateDue As Date) As Boolean
+    Public Function Initialize(ByVal BOMPartRev As String, ByVal Quantity As Double, ByVal WO As String, ByVal WOSfx As String, ByVal DateDue As Date) As Boolean
 
         Try
             ' Example: job "1234" becomes "001234" and suffix "1" becomes "001". Longer values are
@@ -275,7 +275,7 @@ Public Class BOM
         Return sPartNo
     End Function
 
-    Private Sub LoadBOM(ByVal BOMPartRev As String, ByVal Quantity As Integer, ByVal Job As String, ByVal DateDue As Date)
+    Private Sub LoadBOM(ByVal BOMPartRev As String, ByVal Quantity As Double, ByVal Job As String, ByVal DateDue As Date)
         ' One cache file per part-rev, quantity and due date. The part-rev is padded to 20 with
         ' spaces turned into underscores. Quantity 5 becomes "00000005.000000", and the due date
         ' is formatted as yyyyMMdd. Any change to these inputs gives a different file.

@@ -159,6 +159,14 @@ Namespace DevExpress.XtraEditors
 
         Public ReadOnly Property LookAndFeel As New UserLookAndFeel(Me)
 
+        ''' <summary>When False (default), focusing a child does not scroll it into view (a tall child would jump to its top).</summary>
+        Public Property AlwaysScrollActiveControlIntoView As Boolean
+
+        Protected Overrides Function ScrollToControl(activeControl As Control) As Point
+            If AlwaysScrollActiveControlIntoView Then Return MyBase.ScrollToControl(activeControl)
+            Return DisplayRectangle.Location
+        End Function
+
         Protected Overridable Sub OnXtraScroll(e As XtraScrollEventArgs)
             RaiseEvent Scroll(Me, e)
         End Sub

@@ -145,6 +145,13 @@ Namespace DevExpress.XtraEditors.Repository
             End Get
         End Property
 
+        ''' <summary>True between BeginInit and EndInit; the owner editor raises no value events then.</summary>
+        Public ReadOnly Property IsLoading As Boolean
+            Get
+                Return _initCount > 0
+            End Get
+        End Property
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             _initCount += 1
         End Sub
@@ -363,7 +370,7 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Protected Overridable Sub OnEditValueChanged(e As EventArgs)
-            RaiseEvent EditValueChanged(Me, e)
+            If Not _properties.IsLoading Then RaiseEvent EditValueChanged(Me, e)
         End Sub
 
         Private Shared Function SameValue(a As Object, b As Object) As Boolean
@@ -401,7 +408,7 @@ Namespace DevExpress.XtraEditors
         Private Sub RaiseSelectedIndexChangedIfNeeded()
             If MyBase.SelectedIndex = _raisedIndex Then Return
             _raisedIndex = MyBase.SelectedIndex
-            MyBase.OnSelectedIndexChanged(EventArgs.Empty)
+            If Not _properties.IsLoading Then MyBase.OnSelectedIndexChanged(EventArgs.Empty)
         End Sub
 
         Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
@@ -515,6 +522,7 @@ Namespace DevExpress.XtraEditors
         Protected Overrides Sub OnCheckedChanged(e As EventArgs)
             MyBase.OnCheckedChanged(e)
             Invalidate()
+            If _properties.IsLoading Then Return
             RaiseEvent Toggled(Me, EventArgs.Empty)
             RaiseEvent EditValueChanged(Me, EventArgs.Empty)
         End Sub
@@ -588,7 +596,7 @@ Namespace DevExpress.XtraEditors
 
         Protected Overrides Sub OnCheckedChanged(e As EventArgs)
             MyBase.OnCheckedChanged(e)
-            RaiseEvent EditValueChanged(Me, EventArgs.Empty)
+            If Not _properties.IsLoading Then RaiseEvent EditValueChanged(Me, EventArgs.Empty)
         End Sub
     End Class
 
@@ -644,7 +652,7 @@ Namespace DevExpress.XtraEditors
                 If c = _color Then Return
                 _color = c
                 Invalidate()
-                RaiseEvent EditValueChanged(Me, EventArgs.Empty)
+                If Not _properties.IsLoading Then RaiseEvent EditValueChanged(Me, EventArgs.Empty)
             End Set
         End Property
 

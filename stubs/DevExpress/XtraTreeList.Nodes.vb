@@ -99,10 +99,12 @@ Namespace DevExpress.XtraTreeList.Nodes
 
         Public Function GetValue(columnID As Object) As Object
             Dim field As String = TryCast(columnID, String)
-            Dim col As TreeListColumn = ResolveColumn(columnID)
-            ' A name that is no field of the table but names a column reads that column's field.
-            If col IsNot Nothing AndAlso (field Is Nothing OrElse Not HasField(field)) Then field = col.FieldName
-            If Not HasField(field) Then Return Nothing
+            If Not HasField(field) Then
+                ' A column, its index, or a name that is no field of the table but names a column.
+                Dim col As TreeListColumn = ResolveColumn(columnID)
+                field = If(col Is Nothing, Nothing, col.FieldName)
+                If Not HasField(field) Then Return Nothing
+            End If
             Try
                 If _row.RowState = DataRowState.Deleted Then Return _row(field, DataRowVersion.Original)
                 Return _row(field)
