@@ -299,7 +299,10 @@ Namespace DevExpress.XtraBars
                 Dim mi As New ToolStripMenuItem(item.Caption, item.Glyph) With {.Enabled = item.Enabled, .Tag = item, .Name = item.Name}
                 If normal.Options.UseForeColor AndAlso Not normal.ForeColor.IsEmpty Then mi.ForeColor = normal.ForeColor
                 Dim toggle = TryCast(item, BarToggleSwitchItem)
-                If toggle IsNot Nothing Then mi.Checked = toggle.Checked
+                If toggle IsNot Nothing Then
+                    mi.Image = SwitchGlyph(toggle.Checked)
+                    mi.ImageScaling = ToolStripItemImageScaling.None
+                End If
                 If item.Hint <> "" Then mi.ToolTipText = item.Hint
                 AddHandler mi.Click, AddressOf MenuItemClick
                 menu.Items.Add(mi)
@@ -314,8 +317,23 @@ Namespace DevExpress.XtraBars
             If item Is Nothing Then Return
             item.PerformClick()
             Dim toggle = TryCast(item, BarToggleSwitchItem)
-            If toggle IsNot Nothing AndAlso Not mi.IsDisposed Then mi.Checked = toggle.Checked
+            If toggle IsNot Nothing AndAlso Not mi.IsDisposed Then mi.Image = SwitchGlyph(toggle.Checked)
         End Sub
+
+        ''' <summary>A small on/off switch picture shown in front of a toggle item's caption.</summary>
+        Private Shared Function SwitchGlyph(isOn As Boolean) As Image
+            Dim bmp As New Bitmap(26, 14)
+            Using g = Graphics.FromImage(bmp), path As New Drawing2D.GraphicsPath(),
+                  br As New SolidBrush(If(isOn, Color.FromArgb(82, 145, 204), Color.FromArgb(190, 190, 190)))
+                g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+                path.AddArc(0, 0, 13, 13, 90, 180)
+                path.AddArc(12, 0, 13, 13, 270, 180)
+                path.CloseFigure()
+                g.FillPath(br, path)
+                g.FillEllipse(Brushes.White, If(isOn, 14, 2), 2, 9, 9)
+            End Using
+            Return bmp
+        End Function
 
         Private Sub MenuClosed(sender As Object, e As ToolStripDropDownClosedEventArgs)
             _open = False

@@ -436,6 +436,12 @@ Namespace DevExpress.XtraEditors
                 If _properties.Items.Count > 0 Then MyBase.Items.AddRange(_properties.Items.ToArray())
                 EndUpdate()
                 ShowEditValue()
+                ' The list is at least as wide as the widest item (the editor itself may be narrow).
+                Dim widest As Integer = 0
+                For Each it As Object In _properties.Items
+                    widest = Math.Max(widest, TextRenderer.MeasureText(If(it, "").ToString(), Font).Width)
+                Next
+                DropDownWidth = Math.Max(Math.Max(1, Width), widest + SystemInformation.VerticalScrollBarWidth + 8)
             Finally
                 _syncing -= 1
                 _rebuilding = False
