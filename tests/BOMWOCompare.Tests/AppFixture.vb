@@ -94,7 +94,7 @@ Public Class AppFixture
     Public Sub WaitUntil(condition As Func(Of Boolean), Optional seconds As Integer = 90)
         Dim sw = Stopwatch.StartNew
         Do Until Ui(condition)
-            If sw.Elapsed.TotalSeconds > seconds Then Throw New TimeoutException("Condition not met in " & seconds & " s")
+            If sw.Elapsed.TotalSeconds > seconds Then Throw New TimeoutException($"Condition not met in {seconds} s; title: {Ui(Function() Form.lblTitle.Text)}; errors: {String.Join(" | ", Errors)}")
             Thread.Sleep(100)
         Loop
     End Sub
@@ -108,6 +108,32 @@ Public Class AppFixture
            End Sub)
         WaitUntil(Function() Form.cmdReport.Enabled AndAlso Form.TreeFormatter IsNot Nothing AndAlso Not Form.pnlLoading.Visible)
     End Sub
+
+    ''' <summary>A private member of the main form, for tests that begin behind a check or a timer.</summary>
+    Public Function Member(name As String) As Reflection.MemberInfo
+        Return GetType(F_Main).GetMember(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).First
+    End Function
+
+    Public Function Field(name As String) As Object
+        Return CType(Member(name), Reflection.FieldInfo).GetValue(Form)
+    End Function
+
+    Public Function Invoke(name As String, ParamArray args() As Object) As Object
+        Return CType(Member(name), Reflection.MethodInfo).Invoke(Form, args)
+    End Function
+
+    ''' <summary>The node of a tree whose part number is the given one.</summary>
+    Public Shared Function NodeOf(tree As DevExpress.XtraTreeList.TreeList, part As String) As DevExpress.XtraTreeList.Nodes.TreeListNode
+        Dim all As New List(Of DevExpress.XtraTreeList.Nodes.TreeListNode)
+        Dim walk As Action(Of DevExpress.XtraTreeList.Nodes.TreeListNodes) = Sub(nodes)
+                                                                                  For Each n As DevExpress.XtraTreeList.Nodes.TreeListNode In nodes
+                                                                                      all.Add(n)
+                                                                                      walk(n.Nodes)
+                                                                                  Next
+                                                                              End Sub
+        walk(tree.Nodes)
+        Return all.First(Function(n) CStr(n.GetValue("PartNum")).Trim = part)
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Ui(Sub() Form.Close())
