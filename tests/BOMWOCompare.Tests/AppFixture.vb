@@ -101,11 +101,16 @@ Public Class AppFixture
 
     ''' <summary>Picks a BOM and a job in the pickers and presses Go, as a user does.</summary>
     Public Sub Compare(part As String, job As String)
+        WaitUntil(Function() Not Form.pnlLoading.Visible)
         Ui(Sub()
                Form.cboBOM.SelectedItem = Form.cboBOM.Properties.Items.Cast(Of Object).First(Function(i) i.Part = part)
                Form.cboWO.SelectedItem = Form.cboWO.Properties.Items.Cast(Of Object).First(Function(i) i.Job & "-" & i.Suffix = job)
                Form.cmdGo.PerformClick()
            End Sub)
+        WaitUntilCompared()
+    End Sub
+
+    Public Sub WaitUntilCompared()
         WaitUntil(Function() Form.cmdReport.Enabled AndAlso Form.TreeFormatter IsNot Nothing AndAlso Not Form.pnlLoading.Visible)
     End Sub
 

@@ -126,6 +126,9 @@ Public Class FormTests
     <Fact>
     Public Sub DoubleClickOnAStatusCell_AsksForPurchasingRights_WhichStayClosedWithoutTheMenu()
         App.Compare("ASSY-100", "000200-000")
+        For Each rights In {"_userAccessPurch", "_userAccessJob"}
+            CType(App.Member(rights), Reflection.FieldInfo).SetValue(F, F_Main.AccessLevel.NotSet)
+        Next
         App.Ui(Sub()
                    Dim node = AppFixture.NodeOf(F.treeListWO, "MOTOR-10")
                    Dim cell = F.treeListWO.ViewInfo.RowsInfo(node).Cells.Cast(Of DevExpress.XtraTreeList.ViewInfo.CellInfo).First(Function(c) c.Column.Name = "StatusWO")
@@ -152,6 +155,9 @@ Public Class FormTests
         CType(App.Member("_userAccessJob"), Reflection.FieldInfo).SetValue(F, F_Main.AccessLevel.View)
         App.Invoke("LaunchJobForItem", item)
         App.WaitUntil(Function() File.ReadAllText(log).Contains("JB0010GI: open work order 000200-000 in mode V"), 30)
+        For Each rights In {"_userAccessPurch", "_userAccessJob"}
+            CType(App.Member(rights), Reflection.FieldInfo).SetValue(F, F_Main.AccessLevel.NotSet)
+        Next
     End Sub
 
     <Fact>
@@ -164,6 +170,7 @@ Public Class FormTests
                End Sub)
         Assert.True(App.Ui(Function() F.cboWO.ContainsFocus))
         App.Ui(Sub() App.Invoke("cboBOM_KeyDown", F.cboWO, New PreviewKeyDownEventArgs(Keys.Enter)))
-        App.WaitUntil(Function() F.lblTitle.Text = "Comparing ASSY-200 to Job 000300-000")
+        App.WaitUntilCompared()
+        Assert.Equal("Comparing ASSY-200 to Job 000300-000", App.Ui(Function() F.lblTitle.Text))
     End Sub
 End Class
