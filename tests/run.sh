@@ -14,4 +14,5 @@ if [ ${#need[@]} -gt 0 ]; then
 fi
 bash stubs/erp/db/setup.sh
 export MONO_IOMAP=all
-xvfb-run -a dotnet test BOMWOCompare.sln "$@"
+dotnet build BOMWOCompare.sln
+xvfb-run -a dotnet test BOMWOCompare.sln --no-build "$@"
