@@ -1,3 +1,4 @@
+' Stand-in for the DevExpress WinForms controls: DevExpress.Utils.Drawing (painter arguments, the expand-button painter, graphics info).
 Namespace DevExpress.Utils.Drawing
 
     ''' <summary>What a painter needs to draw one element: where, and on which Graphics.</summary>

@@ -1,3 +1,4 @@
+' Stand-in for the DevExpress WinForms controls: the TreeList's columns (DevExpress.XtraTreeList.Columns).
 Imports System.Collections.ObjectModel
 Imports System.Globalization
 Imports DevExpress.Utils

@@ -1,3 +1,4 @@
+' Stand-in for the DevExpress WinForms controls: the TreeList's layout restore from XML.
 Imports System.Globalization
 Imports System.IO
 Imports System.Reflection

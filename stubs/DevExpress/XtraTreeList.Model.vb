@@ -1,3 +1,4 @@
+' Stand-in for the DevExpress WinForms controls: the TreeList's enums, options, hit info and event arguments.
 Imports DevExpress.Utils
 Imports DevExpress.Utils.Drawing
 Imports DevExpress.XtraEditors.Repository

@@ -1,5 +1,5 @@
+' Stand-in for the DevExpress WinForms controls: the TreeList's nodes and node operations.
 Imports System.Collections.ObjectModel
-Imports System.Data
 Imports DevExpress.XtraTreeList.Columns
 
 Namespace DevExpress.XtraTreeList.Nodes

@@ -1,5 +1,5 @@
+' Stand-in for the DevExpress WinForms controls: the TreeList control (binding, drawing, hit tests, expand and collapse).
 Imports System.ComponentModel
-Imports System.Data
 Imports System.Globalization
 Imports System.Reflection
 Imports DevExpress.Utils

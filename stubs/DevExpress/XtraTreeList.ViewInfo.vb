@@ -1,3 +1,4 @@
+' Stand-in for the DevExpress WinForms controls: the TreeList's view info (rows, cells, indents).
 Imports System.Collections.ObjectModel
 Imports DevExpress.Utils.Drawing
 Imports DevExpress.XtraTreeList.Columns

@@ -7,7 +7,6 @@
 '   * a statement that begins with SELECT TOP n / SELECT TOP(n) runs as SELECT … LIMIT n (trailing ";" dropped);
 '   * the command builder quotes identifiers with " and names parameters @column, over the wrapped commands.
 
-Imports System.Data.Common
 
 Public NotInheritable Class ProviderFactory
     Inherits DbProviderFactory

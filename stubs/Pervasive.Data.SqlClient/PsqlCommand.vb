@@ -1,4 +1,4 @@
-Imports System.Data.Common
+' Stand-in for the Pervasive ADO.NET provider: the command, which runs a leading TOP n as LIMIT n through Npgsql.
 Imports System.Text.RegularExpressions
 Imports Npgsql
 

@@ -1,4 +1,4 @@
-Imports System.Data.Common
+' Stand-in for the Pervasive ADO.NET provider: the command builder, over Npgsql.
 Imports Npgsql
 Imports NpgsqlTypes
 

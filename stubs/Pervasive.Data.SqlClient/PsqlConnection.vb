@@ -1,4 +1,4 @@
-Imports System.Data.Common
+' Stand-in for the Pervasive ADO.NET provider: the connection, which takes the Pervasive connection string into Npgsql's.
 Imports Npgsql
 
 ''' <summary>

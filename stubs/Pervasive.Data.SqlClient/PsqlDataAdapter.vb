@@ -1,5 +1,4 @@
-Imports System.Data.Common
-
+' Stand-in for the Pervasive ADO.NET provider: the data adapter.
 ''' <summary>
 ''' A plain data adapter over PsqlCommand: Fill and Update are DbDataAdapter's own; RowUpdating is raised for
 ''' the command builder.

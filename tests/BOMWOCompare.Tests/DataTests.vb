@@ -1,4 +1,3 @@
-Imports System.Text.RegularExpressions
 
 ' The start's groundwork: the launch file, the log, the database connections and the theme.
 <Collection("App")>

@@ -1,5 +1,4 @@
-Imports System.Diagnostics
-
+' Stand-in for the ERP vendor's gssComponents library: gssAnimationController.
 Namespace gssComponents.Animation
 
     ''' <summary>Easing curves for animations.</summary>

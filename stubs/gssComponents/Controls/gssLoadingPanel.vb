@@ -1,3 +1,4 @@
+' Stand-in for the ERP vendor's gssComponents library: gssLoadingPanel.
 Imports System.ComponentModel
 
 Namespace gssComponents.Controls

@@ -1,3 +1,4 @@
+' Stand-in for the ERP vendor's gssComponents library: gssPictureButton.
 Imports System.ComponentModel
 Imports System.Drawing.Drawing2D
 

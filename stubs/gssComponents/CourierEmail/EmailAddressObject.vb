@@ -1,3 +1,4 @@
+' Stand-in for the ERP vendor's gssComponents library: EmailAddressObject.
 Namespace gssComponents.CourierEmail
 
     ''' <summary>One email recipient: an address and the name shown for it. Nothing is sent.</summary>

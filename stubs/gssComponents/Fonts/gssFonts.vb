@@ -1,3 +1,4 @@
+' Stand-in for the ERP vendor's gssComponents library: gssFonts.
 Namespace gssComponents.Fonts
 
     ''' <summary>The library's shared fonts. Missing families are substituted by the system.</summary>

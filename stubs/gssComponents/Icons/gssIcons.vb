@@ -1,3 +1,4 @@
+' Stand-in for the ERP vendor's gssComponents library: gssIcons.
 Namespace gssComponents.Icons
 
     ''' <summary>

@@ -1,3 +1,4 @@
+' Stand-in for the ERP vendor's gssComponents library: gssTheme.
 Namespace gssComponents.Theme
 
     ''' <summary>
