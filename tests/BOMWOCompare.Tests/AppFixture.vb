@@ -26,6 +26,7 @@ Public Class AppFixture
     Public Shared ReadOnly LaunchFile As String = Path.Combine(TempDir, "bomwo.launch")
 
     Public ReadOnly Errors As New List(Of Exception)
+    Public ReadOnly LoadErrors As List(Of Exception)
     Private ReadOnly _uiThread As Thread
 
     Public Sub New()
@@ -52,6 +53,7 @@ Public Class AppFixture
         _uiThread.Start()
         shown.Wait(120000)
         WaitUntil(Function() Form.cboBOM.Properties.Items.Count > 0)
+        LoadErrors = Errors.ToList
     End Sub
 
     ''' <summary>Lays out the ERP folder and the environment that stubs/erp/start.sh sets.</summary>

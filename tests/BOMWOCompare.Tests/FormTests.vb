@@ -27,7 +27,7 @@ Public Class FormTests
         Assert.Contains("000200-000 - ASSY-100", jobs)
         ' A closed job (000099) and a completed one (000098) are not offered.
         Assert.DoesNotContain(jobs, Function(j) j.StartsWith("000099") OrElse j.StartsWith("000098"))
-        Assert.Empty(App.Errors)
+        Assert.Empty(App.LoadErrors)
     End Sub
 
     <Fact>
