@@ -100,6 +100,18 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ColumnHeadersSwitch_ShowsAndHidesTheHeaderLabels()
+        App.Compare("ASSY-100", "000200-000")
+        Dim headers = Function() App.Ui(Function() F.pnlColumnHeaderBOM.Controls.OfType(Of LabelControl).Select(Function(l) l.Text).ToList)
+        Dim headerSwitch = App.Ui(Function() CType(F.cmdSettingsBtn.Panel.UserControl("chkHeaders"), ToggleSwitch))
+        App.Ui(Sub() headerSwitch.IsOn = True)
+        Assert.Contains("Qty", headers())
+        App.Ui(Sub() headerSwitch.IsOn = False)
+        Assert.Empty(headers())
+        App.Ui(Sub() headerSwitch.IsOn = True)
+    End Sub
+
+    <Fact>
     Public Sub ColourKey_CloseButtonTurnsTheKeyOff()
         Dim keySwitch = App.Ui(Function() CType(F.cmdSettingsBtn.Panel.UserControl("chkKey"), ToggleSwitch))
         App.Ui(Sub() keySwitch.IsOn = True)
