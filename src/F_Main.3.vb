@@ -424,6 +424,9 @@ Partial Public Class F_Main
         If Me.BOM IsNot Nothing Then
             ' True only while settings are being applied and reset at the end.
             _bFromSettings = True
+            ' The right-click toggles show the stored choices; their handlers skip their work meanwhile.
+            Me.chkShowDifferences.Checked = My.Settings.showDifferences
+            Me.tglSort.Checked = My.Settings.SortByFileName
             TreeFormatter.LayoutAutoResume = False
             TreeFormatter.LayoutSuspended = True
             If My.Settings.UseParentLine Then
@@ -445,23 +448,22 @@ Partial Public Class F_Main
                 TreeFormatter.ApplyVisibility()
                 Me.treeListBOM.InvalidateNodes()
                 Me.treeListWO.InvalidateNodes()
-                If sender IsNot Nothing Then
-                    Select Case sender.Name
-                        ' Only the sequence sort toggle changes the sort order; other settings
-                        ' only change visibility.
-                        Case "chkSortBySeq"
-                            If My.Settings.SortByFileName Then
-                                ' Part numbers are sorted first, then sequence, so matching parts
-                                ' stay together in both trees.
-                                Me.BOM.TableView.Sort = "PartNoBOM asc, PartNoWO asc, SequenceBOM asc, SequenceWO asc"
-                            Else
-                                Me.BOM.TableView.Sort = "SequenceBOM asc, SequenceWO asc"
-                            End If
-                            ' After the resort the two trees are scrolled back into line.
-                            TreeFormatter.SyncScrolls()
+                Select Case If(sender Is Nothing AndAlso My.Settings.SortByFileName, "chkSortBySeq", sender?.Name)
+                    ' Only the sequence sort toggle, or a new compare (no sender) with the name sort
+                    ' stored, changes the sort order (a new compare is loaded in sequence order);
+                    ' other settings only change visibility.
+                    Case "chkSortBySeq"
+                        If My.Settings.SortByFileName Then
+                            ' Part numbers are sorted first, then sequence, so matching parts
+                            ' stay together in both trees.
+                            Me.BOM.TableView.Sort = "PartNoBOM asc, PartNoWO asc, SequenceBOM asc, SequenceWO asc"
+                        Else
+                            Me.BOM.TableView.Sort = "SequenceBOM asc, SequenceWO asc"
+                        End If
+                        ' After the resort the two trees are scrolled back into line.
+                        TreeFormatter.SyncScrolls()
 
-                    End Select
-                End If
+                End Select
                 If TreeFormatter.LayoutAutoResume Then
                     TreeFormatter.LayoutSuspended = False
                 End If

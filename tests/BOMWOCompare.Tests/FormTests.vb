@@ -82,6 +82,20 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub StoredSortByName_IsAppliedToANewCompare_AndShownOnTheRightClickToggle()
+        My.Settings.SortByFileName = True
+        Try
+            App.Compare("ASSY-100", "000200-000")
+            Dim parts = App.Ui(Function() F.treeListBOM.Nodes(0).Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode).Select(Function(n) CStr(n.GetValue("PartNum")).Trim).ToList)
+            ' The job's own line (no BOM part) first, then the BOM's part numbers in order.
+            Assert.Equal({"WASHER-M6", "BOLT-M6", "HOUSING-20", "MOTOR-10", "OS-PAINT", "WC-ASSY"}, parts)
+            Assert.True(App.Ui(Function() F.tglSort.Checked))
+        Finally
+            My.Settings.SortByFileName = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Settings_LockScrollsSwitchIsStoredAndLinksTheScrollBars()
         App.Compare("ASSY-100", "000200-000")
         Dim lockSwitch = App.Ui(Function() CType(F.cmdSettingsBtn.Panel.UserControl("chkLockScroll"), ToggleSwitch))
