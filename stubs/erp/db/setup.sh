@@ -62,6 +62,13 @@ if [ -z "$cluster" ]; then
 fi
 read -r pg_version pg_cluster pg_port pg_status _ <<<"$cluster"
 if [[ "$pg_status" != online* ]]; then
+    # A socket lock left by a server that no longer runs (a restored machine image) stops the start when its
+    # PID now belongs to another process: drop it.
+    lock=/var/run/postgresql/.s.PGSQL.$pg_port.lock
+    if [ -f "$lock" ] && [ "$(ps -p "$(head -n 1 "$lock")" -o comm= 2>/dev/null || true)" != postgres ]; then
+        log "removing stale $lock"
+        rm -f "$lock" "${lock%.lock}"
+    fi
     log "starting PostgreSQL cluster $pg_version/$pg_cluster (port $pg_port)"
     pg_ctlcluster "$pg_version" "$pg_cluster" start
 fi
