@@ -62,10 +62,12 @@ if [ -z "$cluster" ]; then
 fi
 read -r pg_version pg_cluster pg_port pg_status _ <<<"$cluster"
 if [[ "$pg_status" != online* ]]; then
-    # A socket lock left by a server that no longer runs (a restored machine image) stops the start when its
-    # PID now belongs to another process: drop it.
+    # A socket lock left by a server that no longer answers (killed, still exiting, or its PID now another
+    # process's) stops the start: drop it when nothing answers on its socket.
     lock=/var/run/postgresql/.s.PGSQL.$pg_port.lock
-    if [ -f "$lock" ] && [ "$(ps -p "$(head -n 1 "$lock")" -o comm= 2>/dev/null || true)" != postgres ]; then
+    ready=0
+    pg_isready -q -h /var/run/postgresql -p "$pg_port" || ready=$?
+    if [ -f "$lock" ] && [ "$ready" = 2 ]; then
         log "removing stale $lock"
         rm -f "$lock" "${lock%.lock}"
     fi
