@@ -472,7 +472,9 @@ Public Class gsMenuTheme
                 ' -1 marks an ID field that is not an integer.
                 If Not Integer.TryParse(s, Me.ThemeID) Then Me.ThemeID = -1
 
-                ' Field 2 is always parsed; a blank one yields Segoe UI 9 pt.
+                ' Field 2 is always parsed; a blank one yields Segoe UI 9 pt. The font Clear made
+                ' is released first.
+                Me.Font.Dispose()
                 Me.Font = GetFontByString(sThemeValues(2))
                 Me.BackColor.SetValue(sThemeValues, 10)
                 Me.ForeColor.SetValue(sThemeValues, 11)
@@ -608,12 +610,18 @@ Public Class gsMenuTheme
                          ByRef graphics As Graphics)
         If bSelected = True Then
             If control.Focused = True Then
-                graphics.FillRectangle(New SolidBrush(SelectionFocusedColor.Color), RectBounds)
+                Using fill As New SolidBrush(SelectionFocusedColor.Color)
+                    graphics.FillRectangle(fill, RectBounds)
+                End Using
             Else
-                graphics.FillRectangle(New SolidBrush(Color.Transparent), RectBounds)
+                Using fill As New SolidBrush(SelectionUnfocusedColor.Color)
+                    graphics.FillRectangle(fill, RectBounds)
+                End Using
             End If
         Else
-            graphics.FillRectangle(New SolidBrush(FieldBackColor.Color), RectBounds)
+            Using fill As New SolidBrush(FieldBackColor.Color)
+                graphics.FillRectangle(fill, RectBounds)
+            End Using
         End If
         ' Text always uses the theme font and FieldForeColor, even on a focused selection fill.
         TextRenderer.DrawText(graphics, text, Me.Font, TextBounds, FieldForeColor.Color)

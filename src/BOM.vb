@@ -303,6 +303,9 @@ Public Class BOM
             Try
                 RaiseEvent Update(Me, New BOMUpdateEventArgs("Loading " & BOMPartRev.Trim, "Loading comparison data..."))
                 LoadNodesFromTables(_dtHLinesBOM, _dtOLinesBOM, True)
+                ' Taken from the top-level node before every node is given it; empty when it has
+                ' no location.
+                _sLocation = If(_parentNode.PropertiesBOM.ContainsKey(FieldCols.Location), _parentNode.PropertiesBOM(FieldCols.Location), "")
                 For Each thisNode As BOMNode In Nodes
                     If thisNode.PropertiesBOM IsNot Nothing Then
                         If thisNode.PropertiesBOM.ContainsKey(FieldCols.Location) Then
@@ -313,8 +316,6 @@ Public Class BOM
                     End If
                 Next
                 _sFileNameAndPath = sFileName
-                ' Taken from the top-level node; empty when it has no location.
-                _sLocation = If(_parentNode.PropertiesBOM.ContainsKey(FieldCols.Location), _parentNode.PropertiesBOM(FieldCols.Location), "")
             Catch ex As Exception
                 Throw ex
             End Try
@@ -696,21 +697,20 @@ Public Class BOM
 
             Next
 
-            ' Reached when no child has this part, or when every child with it was taken and this
-            ' suffix/sequence was already used. Such rows become WO-only nodes below.
+            ' Reached when no child has this part, or when every child with it was taken. Such
+            ' rows become WO-only nodes below.
             If Not bAdded Then
                 If Not bSeqCanGoElsewhere Then
                     listExtraRows.Add(row.Row)
                 Else
-                    'This part and seq exist more than once in the WO file.
-                    'If the other place it appears hasn't been associated, put it there.
-                    'If it has been associated, hunt for an appearance where it hasn't been associated yet.
+                    'This part exists more than once in the WO file, more often than in the BOM.
                     If Not dictUsedSeqs.ContainsKey(Integer.Parse(row.Row.Item("Suffix"))) Then
                         dictUsedSeqs.Add(Integer.Parse(row.Row.Item("Suffix")), New List(Of Integer))
                     End If
-                    ' The row gets no node of its own. Recording its sequence keeps any later row
-                    ' with the same suffix and sequence from being assigned.
+                    ' Recording its sequence keeps any later row with the same suffix and sequence
+                    ' from being assigned; the row itself shows as a WO-only line.
                     dictUsedSeqs.Item(Integer.Parse(row.Row.Item("Suffix"))).Add(Integer.Parse(row.Row.Item("Sequence")))
+                    listExtraRows.Add(row.Row)
                 End If
 
             End If

@@ -68,7 +68,7 @@ Optional ExpandToFill As Boolean = False)
         'sets the private variables
         Me._fieldCode = fieldCode
         Me._type = fieldType
-        If Me.Type Is GetType(String) Then Truncate(defaultValue.ToString, maxLength)
+        If Me.Type Is GetType(String) Then defaultValue = Truncate(defaultValue.ToString, maxLength)
         Me.ExpandToFill = ExpandToFill
         Me.FormatType = FormatType
         Me.FormatString = FormatString

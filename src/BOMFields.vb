@@ -75,7 +75,7 @@ Public Module BOMFields
             '   1 -> Some or all purchase order lines exist
             '   2 -> Some purchase order lines received
             '   3 -> All purchase order lines received
-            Fields.Add(BOMHelper.FieldCols.Status, New BOMField(BOMHelper.FieldCols.Status, "", GetType(Integer), 0, False, Fields.Count, BOMField.VisibilityOption.WO, False, False, False, New DatabaseField("Job_Operations", "case when (select count(*) as expr from PO_Lines where Job='{{{Job}}}' and Suffix='{{{Suffix}}}' and Sequence='{{{Seq}}}') = 0 then" & vbTab & "case when (select count(1) from JOBS_IN_PROCESS_G where Job='{{{Job}}}' and Suffix='{{{Suffix}}}' and Seq='{{{Seq}}}') > 0 then 3 else 0 end else (select case when Cast(SHIP_DATE_L as Integer) = 0 then 1 else case when QTY_RECEIVED >= QTY_ORDER or FLAG_RECV_CLOSE='Y' then 3 else 2 end end as tmp from PO_Lines where Job='{{{Job}}}' and Suffix='{{{Suffix}}}' and Seq='{{{Seq}}}') end as Status", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("Job", BOMHelper.FieldCols.Job), _
+            Fields.Add(BOMHelper.FieldCols.Status, New BOMField(BOMHelper.FieldCols.Status, "", GetType(Integer), 0, False, Fields.Count, BOMField.VisibilityOption.WO, False, False, False, New DatabaseField("Job_Operations", "case when (select count(*) as expr from PO_Lines where Job='{{{Job}}}' and Suffix='{{{Suffix}}}' and Sequence='{{{Seq}}}') = 0 then" & vbTab & "case when (select count(1) from JOBS_IN_PROCESS_G where Job='{{{Job}}}' and Suffix='{{{Suffix}}}' and Seq='{{{Seq}}}') > 0 then 3 else 0 end else (select case when Cast(SHIP_DATE_L as Integer) = 0 then 1 else case when QTY_RECEIVED >= QTY_ORDER or FLAG_RECV_CLOSE='Y' then 3 else 2 end end as tmp from PO_Lines where Job='{{{Job}}}' and Suffix='{{{Suffix}}}' and Sequence='{{{Seq}}}') end as Status", New List(Of DatabaseSelectPair) From {New DatabaseSelectPair("Job", BOMHelper.FieldCols.Job), _
                                         New DatabaseSelectPair("Suffix", BOMHelper.FieldCols.Suffix, "000"), _
                                         New DatabaseSelectPair("Seq", BOMHelper.FieldCols.Sequence, "000000")}, False, True), 6))
             'PO, purchase order number the line is ordered on
@@ -116,8 +116,8 @@ Public Module BOMFields
     Friend Function GetFieldCode(name As String) As BOMHelper.FieldCols
         ' EndsWith here is case-sensitive, and a null name throws. WO is stripped before BOM, so
         ' "QtyBOMWO" becomes "Qty", but "QtyWOBOM" only loses "BOM" and stays "QtyWO", which
-        ' matches no case below.
-        If name.EndsWith("WO") Then
+        ' matches no case below. A name that is just "WO" is kept whole.
+        If name.EndsWith("WO") AndAlso name <> "WO" Then
             name = name.Substring(0, name.Length - 2)
         End If
         If name.EndsWith("BOM") Then
@@ -141,8 +141,6 @@ Public Module BOMFields
                 Return BOMHelper.FieldCols.Parent
             Case "location", "loc"
                 Return BOMHelper.FieldCols.Location
-            ' A name written "WO" in capitals is cut to an empty string above, so only other
-            ' casings such as "wo" or "Wo" reach this label.
             Case "job", "wo", "workorder"
                 Return BOMHelper.FieldCols.Job
             Case "lmo"

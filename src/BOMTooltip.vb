@@ -9,8 +9,9 @@ Public Class BOMTooltip
     ''' </summary>
     Public Sub SetTooltip(ByVal Title As String, Optional ByVal ItemsLeft As List(Of gssTooltipItem) = Nothing, Optional ByVal ItemsRight As List(Of gssTooltipItem) = Nothing)
         lblPartNo.Text = Title
-        ' Removes the designer sample labels and any lines from an earlier call, so lines never
-        ' pile up.
+        ' Removes and releases the designer sample labels and any lines from an earlier call, so
+        ' lines never pile up.
+        For Each oldLabel In FlowLeft.Controls.Cast(Of Control).Concat(FlowRight.Controls.Cast(Of Control)).ToList : oldLabel.Dispose() : Next
         FlowLeft.Controls.Clear() : FlowRight.Controls.Clear()
         Dim wFlows As New List(Of FlowLayoutPanel) : wFlows.Add(FlowLeft) : wFlows.Add(FlowRight)
 

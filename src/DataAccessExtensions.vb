@@ -169,7 +169,8 @@ Module DataAccessExtensions
             ' columns were appended: set columns in table order, then key columns. The
             ' dictionaries are filled in that order.
             For Each param As KeyValuePair(Of String, DbType) In DBParams
-                gsDataAccess.AddParameterToCommand(UpdateCommand, "@" & param.Key, param.Value, Nothing, Nothing, Nothing, DataRowVersion.Default)
+                ' Key columns find the row by the values it was read with.
+                gsDataAccess.AddParameterToCommand(UpdateCommand, "@" & param.Key, param.Value, Nothing, Nothing, Nothing, If(DelParams.ContainsKey(param.Key), DataRowVersion.Original, DataRowVersion.Default))
             Next
 
             Dim DeleteCommand As DbCommand = daConC.GetCommand(DeleteCMD)
@@ -213,7 +214,8 @@ Module DataAccessExtensions
             Case GetType(Byte)
                 dbType = DbType.Byte
             Case GetType(Date)
-                dbType = DbType.Date
+                ' Date and DateTime are one type, so this case takes both and keeps the time of day.
+                dbType = DbType.DateTime
             Case GetType(DateTime)
                 dbType = DbType.DateTime
             Case GetType(Double)

@@ -270,10 +270,11 @@ Public Class F_IPM
     Public Shared Function SendIPMText(ByVal iIPM As Long, ByVal sProg As String, ByVal sArgs() As String, _
                                        Optional ByRef menuHandle As Long = -1L, Optional ByVal waitTimeMS As Integer = -1) As String
 
-        ' Each shared call builds its own hidden form. Reading txtIPM.Handle creates the window
-        ' that receives the reply.
-        Dim frm As New BOM_WO_Compare.F_IPM
-        Return frm.SendIPMText(menuHandle, -1, iIPM, sProg, sArgs, waitTimeMS)
+        ' Each shared call builds its own hidden form, released once the reply is in. Reading
+        ' txtIPM.Handle creates the window that receives the reply.
+        Using frm As New BOM_WO_Compare.F_IPM
+            Return frm.SendIPMText(menuHandle, -1, iIPM, sProg, sArgs, waitTimeMS)
+        End Using
     End Function
 
     Public Function SendIPMText(ByRef sMenuHWnd As Long, ByVal sRetHandle As String, ByVal iIPM As Long, ByVal sProg As String, ByVal sArgs() As String, Optional ByVal waitTimeMS As Integer = -1) As String

@@ -307,8 +307,8 @@ Partial Public Class F_Main
 #Region "Selections"
 
     Private Sub cmdGo_Click(sender As Object, e As System.EventArgs) Handles cmdGo.Click
-        'Load BOM
-        If cboWO.SelectedItem.ToString <> "" AndAlso cboBOM.SelectedItem.ToString <> "" Then
+        'Load BOM, once both pickers hold one of their items (not nothing, not typed text)
+        If TypeOf cboWO.SelectedItem Is BOMItem AndAlso TypeOf cboBOM.SelectedItem Is BOMItem Then
             ResetUIClear()
             LoadBOMWO(DirectCast(cboBOM.SelectedItem, BOMItem).Part, DirectCast(cboWO.SelectedItem, BOMItem).Quantity, DirectCast(cboWO.SelectedItem, BOMItem).Job, DirectCast(cboWO.SelectedItem, BOMItem).Suffix, DirectCast(cboWO.SelectedItem, BOMItem).DateDue)
         End If
@@ -359,10 +359,11 @@ Partial Public Class F_Main
             _bChangingCbo = True
             _qtySelectedWO = DirectCast(cboWO.SelectedItem, BOMItem).Quantity
             SetDetailText()
-            ' The WO's part must be a key of dictBOMParts, otherwise the indexer throws
-            ' KeyNotFoundException. Keys were trimmed in GetBOMList, so the lookup must match the
-            ' trimmed part.
-            cboBOM.EditValue = dictBOMParts(DirectCast(cboWO.SelectedItem, BOMItem).Part)
+            ' Keys were trimmed in GetBOMList, so the lookup matches the trimmed part. A part
+            ' with no BOM in the list leaves the BOM picker as it is.
+            If dictBOMParts.ContainsKey(DirectCast(cboWO.SelectedItem, BOMItem).Part.Trim) Then
+                cboBOM.EditValue = dictBOMParts(DirectCast(cboWO.SelectedItem, BOMItem).Part.Trim)
+            End If
             If cboWO.SelectedItem.ToString <> "" AndAlso cboBOM.SelectedItem.ToString <> "" Then
                 cmdReport.Enabled = True
             End If
@@ -436,7 +437,10 @@ Partial Public Class F_Main
             cboBOM.MaximumSize = New Size((pnlBOMHeaderSelectContainer.Width - pnlBOMHeaderSelectContainer.Padding.Left) - pnlBOMHeaderSelectContainer.Padding.Right(), 24)
 
             'Resizing sender based on selection
-            Dim strLength As SizeF = CreateGraphics.MeasureString(sender.Text, sender.Font)
+            Dim strLength As SizeF
+            Using g As Graphics = CreateGraphics()
+                strLength = g.MeasureString(sender.Text, sender.Font)
+            End Using
             ' The 21 pixels added to the measured text width leave room beyond the text itself.
             sender.Width = strLength.Width + 21
         End If
@@ -482,7 +486,8 @@ Partial Public Class F_Main
 
     Private Sub cmdShowDifferences_ItemClick(sender As System.Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles cmdShowDifferences.ItemClick
         ' ApplyVisibility runs with layout suspended and auto-resume off. Both flags are restored
-        ' afterwards, LayoutSuspended first.
+        ' afterwards, LayoutSuspended first. Before the first compare there is nothing to show.
+        If TreeFormatter Is Nothing Then Exit Sub
         TreeFormatter.LayoutSuspended = True
         TreeFormatter.LayoutAutoResume = False
         TreeFormatter.ApplyVisibility()

@@ -22,7 +22,8 @@ Partial Public Class F_Main
     Private Sub cmdCollapseAll_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles cmdCollapseAll.ItemClick
 
         ' Layout work is held off while both trees change and is released only after both are
-        ' done.
+        ' done. Before the first compare there are no trees to change.
+        If TreeFormatter Is Nothing Then Exit Sub
         TreeFormatter.LayoutSuspended = True
         TreeFormatter.LayoutAutoResume = False
 
@@ -40,7 +41,8 @@ Partial Public Class F_Main
     'Expands all nodes of both trees from the right click menu
     Private Sub cmdExpandAll_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles cmdExpandAll.ItemClick
         ' Layout work is held off while both trees change and is released only after both are
-        ' done.
+        ' done. Before the first compare there are no trees to change.
+        If TreeFormatter Is Nothing Then Exit Sub
         TreeFormatter.LayoutSuspended = True
         TreeFormatter.LayoutAutoResume = False
 
@@ -427,6 +429,9 @@ Partial Public Class F_Main
             ' The right-click toggles show the stored choices; their handlers skip their work meanwhile.
             Me.chkShowDifferences.Checked = My.Settings.showDifferences
             Me.tglSort.Checked = My.Settings.SortByFileName
+            ' A caller that holds the layout itself (a new compare) has auto-resume off already;
+            ' a settings change has it on and gets the layout resumed below.
+            Dim bAutoResume As Boolean = TreeFormatter.LayoutAutoResume
             TreeFormatter.LayoutAutoResume = False
             TreeFormatter.LayoutSuspended = True
             If My.Settings.UseParentLine Then
@@ -464,6 +469,7 @@ Partial Public Class F_Main
                         TreeFormatter.SyncScrolls()
 
                 End Select
+                TreeFormatter.LayoutAutoResume = bAutoResume
                 If TreeFormatter.LayoutAutoResume Then
                     TreeFormatter.LayoutSuspended = False
                 End If
@@ -510,7 +516,7 @@ Partial Public Class F_Main
         'If we actually found another process, then try to flash it
         If startProcs.Count < currentProcs.Count Then
             For Each p In currentProcs
-                If startProcs.Contains(p) = False Then FlashWindow(FindWindow(Nothing, p.MainWindowTitle), enuFlashOptions.FLASHW_ALL, 5)
+                If startProcs.Exists(Function(sp) sp.Id = p.Id) = False Then FlashWindow(FindWindow(Nothing, p.MainWindowTitle), enuFlashOptions.FLASHW_ALL, 5)
             Next
         End If
 

@@ -32,7 +32,8 @@ Partial Public Class F_Main
 
         If hwnds.Count < newHwnds.Count Then
             For Each y As Process In newHwnds
-                If Not hwnds.Contains(y) Then
+                ' Each scan makes new Process objects, so windows are matched by process ID.
+                If Not hwnds.Exists(Function(p) p.Id = y.Id) Then
                     FlashWindow(FindWindow(vbNullString, y.MainWindowTitle), enuFlashOptions.FLASHW_ALL, 5)
                     ' The pauses give the new window time to take focus before SendKeys types into
                     ' whichever window is in front.
@@ -103,7 +104,8 @@ Partial Public Class F_Main
 
     Protected Overrides Sub WndProc(ByRef msg As Message)
 
-        If msg.WParam = New IntPtr(5555) Then
+        ' Only WM_SYSCOMMAND (&H112) carries the system-menu item IDs.
+        If msg.Msg = &H112 AndAlso msg.WParam = New IntPtr(5555) Then
             uApp.Debug = True
 
             EnableMenuItem(hSysMenu, ptrEnable, 1)
@@ -112,7 +114,7 @@ Partial Public Class F_Main
             Dim popupMessage As New gssPopupMessage("Debug Enabled", Colors.Colors.MenuTileBlue, Icons.gssIcons.IconImage.Unlock_01, True)
             popupMessage.AddMessage("Debug mode has been enabled", False, "", Nothing, gssPopupMessage.TextType.Normal)
             popupController.AddMessage(popupMessage, False)
-        ElseIf msg.WParam = New IntPtr(5556) Then
+        ElseIf msg.Msg = &H112 AndAlso msg.WParam = New IntPtr(5556) Then
             uApp.Debug = False
 
             EnableMenuItem(hSysMenu, ptrEnable, 0)
@@ -279,10 +281,10 @@ Partial Public Class F_Main
                     TreeFormatter.LayoutAutoResume = True
                     TreeFormatter.LayoutSuspended = False
 
-                    HideLoading()
-
                 End If
             End If
+            ' Hidden whether or not the BOM and its table could be set up.
+            HideLoading()
 
         Catch ex As Exception
 

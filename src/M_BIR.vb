@@ -82,13 +82,15 @@ Module M_BIR
         Do While True
             Try
                 ' Reserves the ID by inserting a placeholder row that StartLoggingBI later fills
-                ' in. Any failed insert, not only a taken key, moves on to the next ID, and the
-                ' loop ends only when an insert succeeds.
+                ' in. An ID taken meanwhile moves on past the highest one; any other failed insert
+                ' ends the loop and reaches the caller.
                 daConC.ExecuteNonQuery(String.Format("Insert Into BIR_PROC_LOG (Log_ID,BiRunID,report_ID,report_sequence,reportname,company_code,USER_ID,JOB_STREAM_ID,SESSION_ID,PROC_ID,DCID,PREPROCINVOKED) 
                     Values ({0},0,0,0,'','','',0,0,0,0,0)", logID))
                 Return logID
             Catch ex As Exception
-                logID += 1
+                Dim nextID As Integer = CInt(daConC.ExecuteScalar("SELECT TOP 1 LOG_ID FROM BIR_PROC_LOG ORDER BY Log_ID DESC", 0) + 1)
+                If nextID <= logID Then Throw
+                logID = nextID
             End Try
         Loop
     End Function
@@ -194,10 +196,11 @@ Module M_BIR
         String2File(sFILENAME, sText, Nothing)
         ' A GSSRL.exe in the debug directory takes precedence over the one in the plugins
         ' directory.
+        ' Both paths are quoted, so folders with spaces reach the launcher whole.
         If FileExists(IO.Path.Combine(GetDebugDir(), "GSSRL.exe"), Nothing) Then
-            sEXE = IO.Path.Combine(GetDebugDir(), "GSSRL.exe") & " " & sFILENAME
+            sEXE = ChrW(34) & IO.Path.Combine(GetDebugDir(), "GSSRL.exe") & ChrW(34) & " " & ChrW(34) & sFILENAME & ChrW(34)
         Else
-            sEXE = IO.Path.Combine(uApp.PluginsDir, "GSSRL.exe") & " " & sFILENAME
+            sEXE = ChrW(34) & IO.Path.Combine(uApp.PluginsDir, "GSSRL.exe") & ChrW(34) & " " & ChrW(34) & sFILENAME & ChrW(34)
         End If
 
         If IsNumeric(Environ("GSSRLIPM")) Then

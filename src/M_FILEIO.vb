@@ -144,7 +144,9 @@ Public Module M_FILEIO
                 sData = System.IO.File.ReadAllText(sPath, encoding)
             Else
                 Try
-                    sData = New StreamReader(assembly.GetManifestResourceStream(sPath)).ReadToEnd()
+                    Using resourceReader As New StreamReader(assembly.GetManifestResourceStream(sPath))
+                        sData = resourceReader.ReadToEnd()
+                    End Using
                 Catch ex As Exception
                     RaiseExceptionFIO(ex, "Unable to find resource: " & sPath, "File2String")
                     If InIDE() Then
@@ -200,20 +202,21 @@ Public Module M_FILEIO
     Public Function ParseCSVFile(sFile As String) As List(Of String())
         Dim FullCSV As New List(Of String())
         Dim row As String()
-        Dim MyReader As New TextFieldParser(sFile)
-        MyReader.TextFieldType = FieldType.Delimited
-        MyReader.Delimiters = New String() {","}
-        ' Read in each row in the file.
-        MyReader.HasFieldsEnclosedInQuotes = True
-        While Not MyReader.EndOfData
-            Try
-                row = MyReader.ReadFields()
-                ' MyReader reads in each line 
-                FullCSV.Add(row)
-            Catch ex As MalformedLineException
-                ' if line isn't formatted correctly, this exception is thrown
-            End Try
-        End While
+        Using MyReader As New TextFieldParser(sFile)
+            MyReader.TextFieldType = FieldType.Delimited
+            MyReader.Delimiters = New String() {","}
+            ' Read in each row in the file.
+            MyReader.HasFieldsEnclosedInQuotes = True
+            While Not MyReader.EndOfData
+                Try
+                    row = MyReader.ReadFields()
+                    ' MyReader reads in each line 
+                    FullCSV.Add(row)
+                Catch ex As MalformedLineException
+                    ' if line isn't formatted correctly, this exception is thrown
+                End Try
+            End While
+        End Using
         Return FullCSV
     End Function
 
@@ -473,10 +476,12 @@ Public Module M_FILEIO
             If bVersionCheck Then
                 Dim vSource As FileVersionInfo = FileVersionInfo.GetVersionInfo(sSource)
                 Dim vTarget As FileVersionInfo = FileVersionInfo.GetVersionInfo(sTarget)
-                If vSource.ProductMajorPart > vTarget.ProductMajorPart Then Return True
-                If vSource.ProductMinorPart > vTarget.ProductMinorPart Then Return True
-                If vSource.ProductBuildPart > vTarget.ProductBuildPart Then Return True
-                If vSource.ProductPrivatePart > vTarget.ProductPrivatePart Then Return True
+                ' The first part that differs decides, so 1.5 is older than 2.0. Equal parts with a
+                ' different version text still count as newer.
+                If vSource.ProductMajorPart <> vTarget.ProductMajorPart Then Return vSource.ProductMajorPart > vTarget.ProductMajorPart
+                If vSource.ProductMinorPart <> vTarget.ProductMinorPart Then Return vSource.ProductMinorPart > vTarget.ProductMinorPart
+                If vSource.ProductBuildPart <> vTarget.ProductBuildPart Then Return vSource.ProductBuildPart > vTarget.ProductBuildPart
+                If vSource.ProductPrivatePart <> vTarget.ProductPrivatePart Then Return vSource.ProductPrivatePart > vTarget.ProductPrivatePart
                 If vSource.ProductVersion <> vTarget.ProductVersion Then Return True
 
             End If
@@ -917,11 +922,11 @@ Public Module M_FILEIO
 
             End While
 
-            ' Paths whose cleanup failed are kept for a later pass. The timer stays stopped until
-            ' another CleanUpTempFilesAsync call restarts it.
-            If _failedCleanUpPaths.Count > 0 Then
-                _cleanUpTempPaths = _failedCleanUpPaths
-            End If
+            ' Paths whose cleanup failed are put back for a later pass, beside any queued
+            ' meanwhile. The timer stays stopped until another CleanUpTempFilesAsync call restarts it.
+            For Each kvpFailed In _failedCleanUpPaths
+                _cleanUpTempPaths.TryAdd(kvpFailed.Key, kvpFailed.Value)
+            Next
 
         End SyncLock
 
@@ -1038,7 +1043,8 @@ Public Module M_FILEIO
     Public Function FindFileInParentDir(fileName As String, startingDirectory As String) As String
         Dim currentDir As String = startingDirectory
         While Not String.IsNullOrWhiteSpace(currentDir)
-            currentDir = M_FILEIO.GetFilePath(currentDir)
+            ' Going up from a path that ends in a separator needs the separator cut first.
+            currentDir = M_FILEIO.GetFilePathDirUp(currentDir)
 
             If M_FILEIO.FileExists(String.Format("{0}\{1}", currentDir, fileName)) Then
                 currentDir = String.Format("{0}\{1}", currentDir, fileName)

@@ -81,13 +81,14 @@ Module M_Intl
         sGSLANG2 = System.Environment.GetEnvironmentVariable("GSLANG2")
 
         ' An unset or empty GSLANG1 selects "000" for both codes. Otherwise each code is padded to
-        ' three digits, e.g. "7" becomes "007", giving names like gsxlate<terminal>007001.out.
+        ' three digits, e.g. "7" becomes "007" and an unset GSLANG2 "000", giving names like
+        ' gsxlate<terminal>007001.out.
         If sGSLANG1 = "" Then
             sGSLANG1 = "000"
             sGSLANG2 = "000"
         Else
             sGSLANG1 = sGSLANG1.PadLeft(3, "0"c)
-            sGSLANG2 = sGSLANG2.PadLeft(3, "0"c)
+            sGSLANG2 = If(sGSLANG2, "").PadLeft(3, "0"c)
         End If
 
 
@@ -184,7 +185,8 @@ Module M_Intl
                     For Each BrowseControl In ModControl.Controls
                         If BrowseControl.HasChildren Then      'I doubt a control would have a child and a tag.
                             CurrI = CurrI + 1
-                            If CurrI <> 0 Then
+                            ' The pop above can leave the array empty, so it grows whenever full.
+                            If CurrI > UBound(ArCtrl) Then
                                 ReDim Preserve ArCtrl(CurrI)
                             End If
                             ArCtrl(CurrI) = BrowseControl

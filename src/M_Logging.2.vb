@@ -449,9 +449,9 @@ Partial Public Module M_Logging
                 End If
             ElseIf TypeOf parameter Is Integer Then
                 ' parameter = INTEGER
-                success = TryGetKeyInt(CInt(parameter), key, True)
+                success = TryGetKeyInt(CInt(parameter), key, throwError)
             Else
-                success = TryGetKeyString(parameter.ToString, key, True)
+                success = TryGetKeyString(parameter.ToString, key, throwError)
             End If
 
             Return success

@@ -302,12 +302,14 @@ Public Module M_Logging
         End Sub
 
         Public Overridable Sub Clear()
+            ' Files created before Clear are no longer tracked or renamed, and the next line
+            ' starts a new file. Forgetting them first keeps the setters below from renaming them.
+            Me.AllLogFiles = New List(Of String)
+            Me.CurrentFilePath = ""
             Me.ProgramType = -1
             Me.LogAssembly = System.Reflection.Assembly.GetEntryAssembly()
-            ' LogName is emptied before TimeStamp, CompanyCode, GSUser and GSTerminal are reset,
-            ' so their setters skip UpdateBaseFileName and rename no files. On a committed log
-            ' this setter and the other locked ones refuse the reset, because Status is cleared
-            ' only further down.
+            ' On a committed log this setter and the other locked ones refuse the reset, because
+            ' Status is cleared only further down.
             Me.LogName = ""
             Me.DebugLevel = 0
             Me.ErrorLinesPresent = False
@@ -330,8 +332,6 @@ Public Module M_Logging
             Me.Status = LoggingStatus.None
             Me.LineNumber = 0
             Me.MinimumDebugLevel = Nothing
-            ' Files created before Clear are no longer tracked or renamed.
-            Me.AllLogFiles = New List(Of String)
             If Me.Headers Is Nothing Then
                 Me.Headers = New LogHeaderCollection(Me)
             Else
@@ -886,7 +886,9 @@ Public Module M_Logging
                     Else
                         Dim logArgs As New List(Of LogHeader)
                         For i As Integer = 0 To (names.Length - 1)
-                            logArgs.Add(New LogHeader(names(i), values(i)))
+                            ' A refused (blank or numeric) name leaves the header nameless; it is left out.
+                            Dim logHeader As New LogHeader(names(i), values(i))
+                            If logHeader.Name IsNot Nothing Then logArgs.Add(logHeader)
                         Next
                         Me.AddRange(logArgs.ToArray(), clear, commit)
                     End If
@@ -1325,7 +1327,9 @@ Public Module M_Logging
                     Else
                         Dim logArgs As New List(Of LogLineParameter)
                         For i As Integer = 0 To (names.Length - 1)
-                            logArgs.Add(New LogLineParameter(names(i), dataTypes(i), grouped(i)))
+                            ' A refused (blank or numeric) name leaves the parameter nameless; it is left out.
+                            Dim logLineParameter As New LogLineParameter(names(i), dataTypes(i), grouped(i))
+                            If logLineParameter.Name IsNot Nothing Then logArgs.Add(logLineParameter)
                         Next
                         Me.AddRange(logArgs.ToArray(), clear, commit)
                     End If

@@ -226,7 +226,7 @@ Public Module M_LoggingHelper
             objLog.CompanyCode = companyCode.Trim()
         End If
         If (filesDir IsNot Nothing) Then
-            objLog.CompanyCode = companyCode.Trim()
+            objLog.NetworkDirectory = filesDir.Trim()
         End If
         If (gsUser IsNot Nothing) Then
             objLog.GSUser = gsUser.Trim()
@@ -449,8 +449,11 @@ Public Module M_LoggingHelper
             End If
         Catch ex As Exception
             ' A failure while writing a line is reported as ErrorNotCritical (0), so it is
-            ' recorded only when the log's DebugLevel is 0 or higher.
-            DLException(objLog, ex, description, debugLevel:=DebugLevelType.ErrorNotCritical)
+            ' recorded only when the log's DebugLevel is 0 or higher. That report comes back here
+            ' with this method's name as the caller, and a second failure is not reported again.
+            If memberName <> System.Reflection.MethodBase.GetCurrentMethod().Name Then
+                DLException(objLog, ex, description, debugLevel:=DebugLevelType.ErrorNotCritical)
+            End If
         End Try
     End Sub
 
@@ -497,7 +500,7 @@ Public Module M_LoggingHelper
             ' -- Log the exception --
             DL(objlog, description, debugLevel, exceptionAsString, memberName, sourcefilePath, sourceLineNumber)
             If (exception IsNot Nothing AndAlso exception.InnerException IsNot Nothing) Then
-                DLException(exception.InnerException, debugLevel:=DebugLevelType.ErrorCritical)
+                DLException(objlog, exception.InnerException, debugLevel:=DebugLevelType.ErrorCritical)
             End If
         Catch ex As Exception
             ' The name check stops recursion. The call below passes this method's own name as
@@ -796,11 +799,11 @@ Public Module M_LoggingHelper
             Optional ByVal exceptionString As String = Nothing, _
             Optional ByVal caller As System.Reflection.MethodInfo = Nothing)
 
-        Dim callingMethod As System.Reflection.MethodInfo
+        Dim callingMethod As System.Reflection.MethodBase
 
         ' Module.Name is passed where a source file path is expected, so the Module column shows
-        ' the module's file name.
-        callingMethod = If(caller Is Nothing, System.Reflection.MethodBase.GetCurrentMethod(), caller)
+        ' the module's file name. Without a caller, the method one frame up is the one logged.
+        callingMethod = If(caller Is Nothing, New StackFrame(1).GetMethod(), caller)
 
         DL(description, debugLevel, exceptionString, callingMethod.Name, callingMethod.Module.Name)
 
@@ -910,9 +913,8 @@ Public Module M_MessageBoxHelper
             ' BeginInvoke runs ShowSyncMessageBox on a thread-pool thread, so the caller does not
             ' wait. The handle is written back through the ByRef argument for the next duplicate
             ' check.
+            Threading.Interlocked.Increment(AsyncMessageBoxCount)
             asyncResult = dM.BeginInvoke(message, caption, buttons, images, ar, Nothing)
-
-            AsyncMessageBoxCount += 1
         End If
 
     End Sub
@@ -941,13 +943,16 @@ Public Module M_MessageBoxHelper
     ''' <remarks></remarks>
     Private Sub ProcessMessageBoxAsync(ByVal iasyncResult As IAsyncResult, ByVal callback As ProcessAsyncMessageBoxDelegate)
 
-        Dim ret As DialogResult = GetAsyncMessageBoxResult(iasyncResult)
-        If (callback IsNot Nothing) Then
-            ' The callback runs on the thread-pool thread, not the UI thread, so any form or
-            ' control it touches must be reached through Invoke.
-            callback.Invoke(ret)
-        End If
-        AsyncMessageBoxCount -= 1
+        Try
+            Dim ret As DialogResult = GetAsyncMessageBoxResult(iasyncResult)
+            If (callback IsNot Nothing) Then
+                ' The callback runs on the thread-pool thread, not the UI thread, so any form or
+                ' control it touches must be reached through Invoke.
+                callback.Invoke(ret)
+            End If
+        Finally
+            Threading.Interlocked.Decrement(AsyncMessageBoxCount)
+        End Try
 
     End Sub
 
@@ -1008,9 +1013,8 @@ Public Module M_MessageBoxHelper
         If (asyncResult Is Nothing OrElse asyncResult.IsCompleted) Then
             ' -- Execute displayMessage asynchronously --
             Dim ar As AsyncCallback = Sub(result As IAsyncResult) ProcessInputBoxAsync(result, callback)
+            Threading.Interlocked.Increment(AsyncInputBoxCount)
             asyncResult = dM.BeginInvoke(prompt, title, defaultResponse, xPos, yPos, ar, Nothing)
-
-            AsyncInputBoxCount += 1
         End If
 
     End Sub
@@ -1037,11 +1041,14 @@ Public Module M_MessageBoxHelper
     ''' <remarks></remarks>
     Private Sub ProcessInputBoxAsync(ByVal iasyncResult As IAsyncResult, ByVal callback As ProcessAsyncInputBoxDelegate)
 
-        Dim ret As String = GetAsyncInputBoxResult(iasyncResult)
-        If (callback IsNot Nothing) Then
-            callback.Invoke(ret)
-        End If
-        AsyncInputBoxCount -= 1
+        Try
+            Dim ret As String = GetAsyncInputBoxResult(iasyncResult)
+            If (callback IsNot Nothing) Then
+                callback.Invoke(ret)
+            End If
+        Finally
+            Threading.Interlocked.Decrement(AsyncInputBoxCount)
+        End Try
 
     End Sub
 

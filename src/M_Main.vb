@@ -471,10 +471,13 @@ Module M_Main
         'If both this types then look at the numbers
         If IsNumeric(obj1) AndAlso IsNumeric(obj2) Then
             'if comparing doubles, round them off to avoid possible inequalities
+            ' Each Double is rounded to at most four decimals. For example, 1.23456 becomes
+            ' 1.2346. The "=" on Object then compares numerically, so numeric strings also
+            ' match, for example "5" and 5.0 are equal.
+            If obj1.GetType Is GetType(Double) Then
+                obj1 = Double.Parse(DirectCast(obj1, Double).ToString("###########0.0###"))
+            End If
             If obj2.GetType Is GetType(Double) Then
-                ' Only obj2 is rounded, to at most four decimals. For example, 1.23456 becomes
-                ' 1.2346. The "=" on Object then compares numerically, so numeric strings also
-                ' match, for example "5" and 5.0 are equal.
                 obj2 = Double.Parse(DirectCast(obj2, Double).ToString("###########0.0###"))
             End If
             Return (obj1 = obj2)

@@ -98,7 +98,7 @@ Module M_PPET
         svrCommon = GetUNCName(sNPath, True)
 
         If svrCommon <> "" AndAlso sCoCode <> "" Then
-            anconCommon.ConnectionString = "Provider=PervasiveOLEDB;Data Source=GLOBALCOMMON;Location=" & svrCommon & ";User ID=Master;Password=master"
+            anconCommon.ConnectionString = "Provider=PervasiveOLEDB;Data Source=GLOBALCOMMON;Location=" & svrCommon & ";User ID=" & My.Settings.CommonDBUser & ";Password=" & My.Settings.CommonDBPassword
 
             anconCommon.Open()
             If anconCommon.State = ConnectionState.Open Then
@@ -160,7 +160,7 @@ Module M_PPET
 
         If Not svrCommon = "" Then
             If Not sCoCode = "" Then
-                anconCommon.ConnectionString = "Provider=PervasiveOLEDB;Data Source=GLOBALCOMMON;Location=" & svrCommon & ";User ID=Master;Password=master"
+                anconCommon.ConnectionString = "Provider=PervasiveOLEDB;Data Source=GLOBALCOMMON;Location=" & svrCommon & ";User ID=" & My.Settings.CommonDBUser & ";Password=" & My.Settings.CommonDBPassword
 
                 anconCommon.Open()
                 If anconCommon.State = ConnectionState.Open Then
@@ -175,7 +175,7 @@ Module M_PPET
                         sPass = DecryptString(drComm("PPass"))
                         drComm.Close()
                         anconCommon.Dispose()
-                        If sUser <> "Master" Or sPass <> "master" Then
+                        If sUser <> My.Settings.CommonDBUser Or sPass <> My.Settings.CommonDBPassword Then
                             Return "DB"
                         End If
                     End If
@@ -183,14 +183,14 @@ Module M_PPET
                 anconCommon.Dispose()
             End If
             If Dir(sNPath & "\EPP" & sCoCode & ".PWD") = "" Then
-                sUser = "Master"
-                sPass = "master"
+                sUser = My.Settings.CommonDBUser
+                sPass = My.Settings.CommonDBPassword
             Else
                 'read from file
                 sFile = File.ReadAllLines(sNPath & "\EPP" & sCoCode & ".PWD")
                 sUser = DecryptString(sFile(0))
                 sPass = DecryptString(sFile(1))
-                If sUser <> "Master" Or sPass <> "master" Then
+                If sUser <> My.Settings.CommonDBUser Or sPass <> My.Settings.CommonDBPassword Then
                     Return "PWD"
                 End If
 

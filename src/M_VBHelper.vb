@@ -914,6 +914,8 @@ Public Module M_VBHelper
         End If
 
         Dim stringLength = hexString.Length
+        ' Fewer than two characters hold no byte.
+        If stringLength < 2 Then Return New Byte() {}
         Dim i As Integer = 0
         ' The array is sized generously and trimmed after the loop. For "0AFF" with hexLength 2, 3
         ' slots are made, indices 0 and 1 are written, and ReDim keeps 2 bytes.

@@ -56,9 +56,10 @@ dwProcessId As Integer) As IntPtr
 
             ' Before 2016 the config file is rewritten, the job runs through WRUNCBL, and the
             ' original text is written back. The restore sits outside the Try, so it runs even
-            ' when the run throws.
+            ' when the run throws; the failure then reaches the caller.
             If uApp.GSSVersion < 2016 Then
                 Dim CBLFile = File2String(uApp.ETCDir & "\CBLCONFI." & uApp.Terminal)
+                Dim runError As Exception = Nothing
                 Try
                     Dim fileAsLines = Split(CBLFile, Environment.NewLine)
                     Dim newFile As String = ""
@@ -90,11 +91,12 @@ dwProcessId As Integer) As IntPtr
                     String2File(uApp.ETCDir & "\CBLCONFI." & uApp.Terminal, newFile)
                     ReturnFile = RunCOBOLProgramSYS100(COBOLProgram, True, -1, pInputString, sCoCode, UseWRUNInsteadOfGSSTask:=True)
                 Catch ex As Exception
-
+                    runError = ex
                 End Try
 
                 'Restore CBLCONFI
                 String2File(uApp.ETCDir & "\CBLCONFI." & uApp.Terminal, CBLFile)
+                If runError IsNot Nothing Then Throw runError
             Else
                 ReturnFile = RunCOBOLProgramSYS100(COBOLProgram, True, -1, pInputString, sCoCode, UseWRUNInsteadOfGSSTask:=False)
             End If
@@ -137,9 +139,8 @@ dwProcessId As Integer) As IntPtr
             pInputString = ""
             bProceed = True
             COBOLProgram = "PUR064GH"
-            ' CMPNY comes from uApp.DefaultCoCode. sCoCode only reaches the COMPANYCODE header
-            ' line.
-            pInputString = "CMPNY::" & uApp.DefaultCoCode & Environment.NewLine &
+            ' CMPNY and the COMPANYCODE header line both name the requested company.
+            pInputString = "CMPNY::" & sCoCode & Environment.NewLine &
             "CALLING-PGM::BOMWOCompare.exe" & Environment.NewLine &
             "PO::" & PO & Environment.NewLine &
             "MODE::" & sPOMode
@@ -185,13 +186,14 @@ dwProcessId As Integer) As IntPtr
             bProceed = True
             COBOLProgram = "JB0010GI"
             ' Integer.Parse throws on a non-numeric Job before anything is launched. Job "123"
-            ' with Sfx 4 ends the text with "000123WO-SUFFIX::004".
+            ' with Sfx 4 ends the text with the lines "WORK-ORDER::000123" and "WO-SUFFIX::004".
             pInputString = "CMPNY::" & sCoCode & Environment.NewLine &
             "CALLING-PGM::BOMWOCompare.exe" & Environment.NewLine &
             "ORDER-NO::" & Job & Environment.NewLine &
-            "ORDER-LINE::" & Sfx.ToString & Environment.NewLine &
+            "ORDER-LINE::" & Line.ToString & Environment.NewLine &
             "SWITCH::" & sPOMode & Environment.NewLine &
-            "WORK-ORDER::" & Integer.Parse(Job).ToString("000000") & "WO-SUFFIX::" & Sfx.ToString("000")
+            "WORK-ORDER::" & Integer.Parse(Job).ToString("000000") & Environment.NewLine &
+            "WO-SUFFIX::" & Sfx.ToString("000")
 
             If bProceed Then
                 System.Environment.SetEnvironmentVariable("GSSPARMFILE", InputFile, EnvironmentVariableTarget.Process)
@@ -295,8 +297,8 @@ dwProcessId As Integer) As IntPtr
                 sRet = ""
             End If
         Catch ex As Exception
-            ' Any failure here reaches the caller as error 60000.
-            Err.Raise(60000, "(" & Err.Number & ") " & Err.Description)
+            ' Any failure here reaches the caller as error 60000, with the original message.
+            Err.Raise(60000, , "(" & Err.Number & ") " & Err.Description)
         End Try
         Return sRet
     End Function

@@ -481,17 +481,17 @@ Public Class TreeListFormatter
         If My.Settings.lockScrolls Then
             If sender Is _tree1 Then
                 ' Delta is positive when the wheel turns away from the user, so subtracting it
-                ' scrolls up. Max stops at the top. With lockScrolls on, the opposite panel is
-                ' driven.
-                _form.pnlTreeRightScroll.VerticalScroll.Value = Math.Max(_form.pnlTreeLeftScroll.VerticalScroll.Value - e.Delta, 0)
+                ' scrolls up. Max stops at the top and Min at the bottom. With lockScrolls on, the
+                ' opposite panel is driven.
+                _form.pnlTreeRightScroll.VerticalScroll.Value = Math.Min(Math.Max(_form.pnlTreeLeftScroll.VerticalScroll.Value - e.Delta, 0), _form.pnlTreeRightScroll.VerticalScroll.Maximum)
             Else
-                _form.pnlTreeLeftScroll.VerticalScroll.Value = Math.Max(_form.pnlTreeRightScroll.VerticalScroll.Value - e.Delta, 0)
+                _form.pnlTreeLeftScroll.VerticalScroll.Value = Math.Min(Math.Max(_form.pnlTreeRightScroll.VerticalScroll.Value - e.Delta, 0), _form.pnlTreeLeftScroll.VerticalScroll.Maximum)
             End If
         Else
             If sender Is _tree1 Then
-                _form.pnlTreeLeftScroll.VerticalScroll.Value = Math.Max(_form.pnlTreeLeftScroll.VerticalScroll.Value - e.Delta, 0)
+                _form.pnlTreeLeftScroll.VerticalScroll.Value = Math.Min(Math.Max(_form.pnlTreeLeftScroll.VerticalScroll.Value - e.Delta, 0), _form.pnlTreeLeftScroll.VerticalScroll.Maximum)
             Else
-                _form.pnlTreeRightScroll.VerticalScroll.Value = Math.Max(_form.pnlTreeRightScroll.VerticalScroll.Value - e.Delta, 0)
+                _form.pnlTreeRightScroll.VerticalScroll.Value = Math.Min(Math.Max(_form.pnlTreeRightScroll.VerticalScroll.Value - e.Delta, 0), _form.pnlTreeRightScroll.VerticalScroll.Maximum)
             End If
         End If
     End Sub

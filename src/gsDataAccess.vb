@@ -396,6 +396,7 @@ Public Class gsDataAccess
 
                 If Not useGivenCoCode OrElse coCode = "" Then
                     coCode = GetPE(sText, "COMPANYCODE")
+                    If coCode = "%NF%" Then Throw New ArgumentException("Launch file has no company code.")
                 End If
 
             End If
@@ -438,6 +439,8 @@ Public Class gsDataAccess
             Me.Provider = ProviderType.Pervasive
 
             If Not TryOpenConnection() Then
+                ' The failed connection goes, so the next open is made for the new name.
+                Call FlushConnection()
                 Me.DatabaseName = "GLOBAL_" & coCode
             End If
 
@@ -1218,13 +1221,17 @@ Public Class gsDataAccess
 
     Public Sub DeployTransaction(ByRef dataAdapter As Data.Common.DbDataAdapter, ByRef dataSet As DataSet, Optional ByVal tableName As String = Nothing, Optional ByVal disposeAllObjects As Boolean = True)
         Dim transaction As Data.Common.DbTransaction = Nothing
+        Dim connection As Data.Common.DbConnection = Nothing
         Try
             transaction = InitTransaction()
+            ' Kept here, because a committed transaction no longer names its connection.
+            connection = transaction.Connection
             UpdateTransaction(transaction, dataAdapter, dataSet, tableName)
             CommitTransaction(transaction)
         Finally
 
             Call FlushTransaction(transaction)
+            Call EnsureConnectionClosed(connection)
 
             If disposeAllObjects Then
                 Call gsDataAccess.FlushDataSetObjects(dataSet, dataAdapter)
@@ -1235,13 +1242,17 @@ Public Class gsDataAccess
 
     Public Sub DeployTransaction(ByRef dataAdapter As Data.Common.DbDataAdapter, ByRef dataTable As DataTable, Optional ByVal disposeAllObjects As Boolean = True)
         Dim transaction As Data.Common.DbTransaction = Nothing
+        Dim connection As Data.Common.DbConnection = Nothing
         Try
             transaction = InitTransaction()
+            ' Kept here, because a committed transaction no longer names its connection.
+            connection = transaction.Connection
             UpdateTransaction(transaction, dataAdapter, dataTable)
             CommitTransaction(transaction)
         Finally
 
             Call FlushTransaction(transaction)
+            Call EnsureConnectionClosed(connection)
 
             If disposeAllObjects Then
                 Call gsDataAccess.FlushDataAdapters(New Data.Common.DbDataAdapter() {dataAdapter})
@@ -1324,12 +1335,13 @@ Public Class gsDataAccess
         Try
             SyncLock executeLock
                 command = GetCommand(query, connection)
-                dataReader = command.ExecuteReader
+                ' A connection opened for this call stays open for the reader and closes with it.
+                dataReader = command.ExecuteReader(If(MaintainConnectionState, CommandBehavior.Default, CommandBehavior.CloseConnection))
             End SyncLock
         Catch ex As Exception
+            EnsureConnectionClosed(connection)
             Throw
         Finally
-            EnsureConnectionClosed(connection)
             FlushCommand(command)
             'Return dataReader in last Line
         End Try
@@ -1737,20 +1749,21 @@ Public Class gsDataAccess
 
     End Function
 
-    Public Sub ExecuteNonQueryAsync(ByVal query As String)
+    Public Async Function ExecuteNonQueryAsync(ByVal query As String) As Task
         Dim command As Data.Common.DbCommand = Nothing
         Dim connection As Data.Common.DbConnection = Nothing
         Try
             SyncLock executeLock
                 command = GetCommand(query, connection) 'This should set the command for execution within the scope of the object as the component method of retreiving the command is surrounded by the lock statement.
-                command.ExecuteNonQueryAsync()
             End SyncLock
+            ' Awaited before the connection and command are released below.
+            Await command.ExecuteNonQueryAsync()
         Finally
             Call EnsureConnectionClosed(connection)
             Call FlushCommand(command)
         End Try
 
-    End Sub
+    End Function
 #End Region
 
 End Class

@@ -48,10 +48,11 @@ Public Class gssTreeList
             Return _layout
         End Get
         Set(value As BOMLayouts.Layouts)
-            ' Assigning the current layout again does not reload the layout file.
+            ' Assigning the current layout again does not reload the layout file, and a layout
+            ' without a file keeps the columns it has.
             If value <> _layout Then
                 _layout = value
-                RestoreLayoutFromXml(GetLayoutPath(_layout))
+                If GetLayoutPath(_layout) IsNot Nothing Then RestoreLayoutFromXml(GetLayoutPath(_layout))
             End If
         End Set
     End Property
@@ -192,7 +193,8 @@ Public Class gssTreeList
             e.Graphics.DrawLine(New Pen(tempColor), rect.X + rect.Width - 1, rect.Y, rect.X + rect.Width - 1, rect.Y + rect.Height - 1)
         End If
 
-
+        ' GetCellFont makes a new font for every cell, released once the cell is drawn.
+        textFont.Dispose()
         e.Handled = True
     End Sub
 
@@ -503,7 +505,7 @@ Public Class gssTreeList
         End If
 
         If treeListColumn.Name = "PartNum" OrElse treeListColumn.Name = BOMHelper.FieldCols.PartNo.ToString & "WO" OrElse treeListColumn.Name = BOMHelper.FieldCols.PartNo.ToString & "BOM" Then
-            ' A new Font is made on every call.
+            ' A new Font is made on every call; the caller disposes it.
             Return New Font("Segoe UI Semibold", 9, fontStyle)
         Else
             Return New Font("Segoe UI", 8.25, fontStyle)

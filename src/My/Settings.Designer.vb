@@ -173,6 +173,22 @@ Namespace My
                 Me("MaterialOnly") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+        Public ReadOnly Property CommonDBUser() As String
+            Get
+                Return CType(Me("CommonDBUser"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+        Public ReadOnly Property CommonDBPassword() As String
+            Get
+                Return CType(Me("CommonDBPassword"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -29,6 +29,23 @@ Public Class CompareTests
     End Sub
 
     <Fact>
+    Public Sub Compare_ASecondJobLineOfAPartTheBomHasOnce_ShowsAsAJobOnlyLine()
+        App.Compare("ASSY-200", "000300-000")
+        Dim seals = App.Form.BOM.Nodes.Where(Function(n) n.PartRev() = "SEAL-KIT").ToList
+        Assert.Equal(2, seals.Count)
+        Assert.Equal(3.0, CDbl(seals.Single(Function(n) n.PropertiesBOM IsNot Nothing).PropertiesWO(FieldCols.Quantity)))
+        Assert.Equal(1.0, CDbl(seals.Single(Function(n) n.PropertiesBOM Is Nothing).PropertiesWO(FieldCols.Quantity)))
+    End Sub
+
+    <Fact>
+    Public Sub CompareRules_RoundBothQuantities_AndReadAJobColumnNamedWO()
+        ' Equal quantities with more than four decimals are equal; different ones are not.
+        Assert.True(IsEqual(1.23456, 1.23456))
+        Assert.False(IsEqual(1.23456, 1.2347))
+        Assert.Equal(FieldCols.Job, BOMFields.GetFieldCode("WO"))
+    End Sub
+
+    <Fact>
     Public Sub JobLines_GetTheirPurchaseOrderStatus()
         App.Compare("ASSY-100", "000200-000")
         Dim status = Function(part As String) CInt(Node(part).PropertiesWO(FieldCols.Status))

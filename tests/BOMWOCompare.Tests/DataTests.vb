@@ -13,6 +13,10 @@ Public Class DataTests
         Assert.Equal("GLOBALABC", daCon.DatabaseName)
         Assert.True(daCon.GetData("select JOB from JOB_HEADER where SUFFIX = '000'").Rows.Count >= 4)
         Assert.Equal("BOMWOCompare_4849.rpt", CStr(daConC.GetData("select REPORT_FILE from BIR_USER where REPORT_ID = 4849").Rows(0)(0)).Trim, ignoreCase:=True)
+        ' A reader from a connection opened for the call stays readable until it is closed.
+        Using reader = daConC.GetDataReader("select REPORT_FILE from BIR_USER where REPORT_ID = 4849")
+            Assert.True(reader.Read())
+        End Using
     End Sub
 
     <Fact>
@@ -30,6 +34,7 @@ Public Class DataTests
         Try
             Dim da = gsDataAccess.GetGlobalCCCAccess("ZZZ", , 5, 5, useProvidedCoCode:=True)
             Assert.Equal("GLOBAL_ZZZ", da.DatabaseName)
+            Assert.Equal(1, CInt(da.ExecuteScalar("select 1")))
         Finally
             Environment.SetEnvironmentVariable("GSCMPNYDB", saved)
         End Try
@@ -51,11 +56,24 @@ Public Class DataTests
         Dim glog = Directory.GetFiles(AppFixture.TempDir, "5000--4--*.glog").Single
         Assert.Contains("compare log check", File.ReadAllText(glog))
 
+        ' A cleared log that is given a new name writes a new file.
+        Dim other As Log = Nothing
+        SetupLog(other, "ClearCheck", True, 999)
+        DL(other, "first log line")
+        Dim firstFile = Path.Combine(AppFixture.TempDir, "5000--4--ClearCheck--1.glog")
+        other.Clear()
+        other.LogName = "ClearCheck2"
+        other.DebugLevel = 999
+        other.StartLogging()
+        DL(other, "second log line")
+        Assert.DoesNotContain("second log line", File.ReadAllText(firstFile))
+        Assert.Contains("second log line", File.ReadAllText(Path.Combine(AppFixture.TempDir, "5000--4--ClearCheck2--1.glog")))
+
         ' DEBUG::1 in the launch file turns full logging on; any other value leaves it off.
         Assert.Equal(999, GetDebugLevelFromLaunchFile(AppFixture.LaunchFile))
-        Dim other = Path.Combine(AppFixture.TempDir, "debug2.launch")
-        File.WriteAllText(other, "COMPANYCODE::ABC" & vbCrLf & "DEBUG::2" & vbCrLf)
-        Assert.Equal(0, GetDebugLevelFromLaunchFile(other))
+        Dim otherLaunch = Path.Combine(AppFixture.TempDir, "debug2.launch")
+        File.WriteAllText(otherLaunch, "COMPANYCODE::ABC" & vbCrLf & "DEBUG::2" & vbCrLf)
+        Assert.Equal(0, GetDebugLevelFromLaunchFile(otherLaunch))
     End Sub
 
     <Fact>
@@ -68,6 +86,17 @@ Public Class DataTests
         ' Only #AARRGGBB is read; anything else keeps the default colour.
         Assert.Equal(Color.Black.ToArgb, theme.ForeColor.Color.ToArgb)
         Assert.Equal(Color.FromArgb(255, 240, 240, 240).ToArgb, New gsMenuTheme("").BackColor.Color.ToArgb)
+
+        ' A selected item of a list that has no focus is filled with the unfocused selection colour.
+        Using themed As New Form, list As New ComboBox, picture As New Bitmap(200, 20), g = Graphics.FromImage(picture)
+            list.Items.Add("BOLT-M6")
+            list.SelectedIndex = 0
+            themed.Controls.Add(list)
+            theme.InitializeForm(themed)
+            g.Clear(Color.Black)
+            GetType(ComboBox).GetMethod("OnDrawItem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {New DrawItemEventArgs(g, list.Font, New Rectangle(0, 0, 200, 20), 0, DrawItemState.Selected)})
+            Assert.Equal(theme.SelectionUnfocusedColor.Color.ToArgb, picture.GetPixel(195, 1).ToArgb)
+        End Using
     End Sub
 
     <Fact>
@@ -82,5 +111,13 @@ Public Class DataTests
         File.SetLastWriteTime(source, Now.AddHours(2))
         Assert.True(CopyFileIfNewer(source, target))
         Assert.Equal("new", File.ReadAllText(target))
+
+        ' With the version check, an older version (2.9) does not replace a newer one (7.0), however new its file.
+        Dim bin = AppDomain.CurrentDomain.BaseDirectory
+        File.Copy(Path.Combine(bin, "xunit.core.dll"), source, True)
+        File.Copy(Path.Combine(bin, "Npgsql.dll"), target, True)
+        File.SetLastWriteTime(source, Now.AddHours(3))
+        Assert.True(CopyFileIfNewer(source, target, , True))
+        Assert.Equal(FileVersionInfo.GetVersionInfo(Path.Combine(bin, "Npgsql.dll")).ProductVersion, FileVersionInfo.GetVersionInfo(target).ProductVersion)
     End Sub
 End Class

@@ -38,6 +38,24 @@ Public Class FormTests
 
         App.Ui(Sub() F.cboBOM.SelectedItem = F.cboBOM.Properties.Items.Cast(Of Object).First(Function(i) i.Part = "ASSY-100"))
         Assert.Equal({"000200-000 - ASSY-100"}, Items(F.cboWO))
+
+        ' A job whose part is not in the BOM list leaves the BOM picker, and the next job still syncs it.
+        App.Ui(Sub() F.cboBOM.EditValue = "")
+        App.Ui(Sub() F.cboWO.SelectedItem = F.cboWO.Properties.Items.Cast(Of Object).First(Function(i) i.Job = "000400"))
+        App.Ui(Sub() F.cboWO.SelectedItem = F.cboWO.Properties.Items.Cast(Of Object).First(Function(i) i.Job = "000300"))
+        Assert.Equal("ASSY-200", App.Ui(Function() CStr(F.cboBOM.SelectedItem.Part)))
+    End Sub
+
+    <Fact>
+    Public Sub RightClickMenu_BeforeACompare_LeavesTheEmptyTrees()
+        App.WaitUntil(Function() Not F.pnlLoading.Visible)
+        App.Ui(Sub()
+                   App.Invoke("ResetUIClear")
+                   F.cmdShowDifferences.PerformClick()
+                   F.cmdExpandAll.PerformClick()
+                   F.cmdCollapseAll.PerformClick()
+               End Sub)
+        Assert.Null(F.TreeFormatter)
     End Sub
 
     <Fact>
@@ -104,6 +122,8 @@ Public Class FormTests
         Assert.False(My.Settings.lockScrolls)
         App.Ui(Sub() lockSwitch.IsOn = True)
         Assert.True(My.Settings.lockScrolls)
+        ' A settings change hands the trees' layout back to them when it is done.
+        Assert.True(App.Ui(Function() F.treeListBOM.LayoutAutoResume AndAlso F.treeListWO.LayoutAutoResume))
 
         ' With the lock on, scrolling the BOM side moves the job side too.
         App.Ui(Sub()
@@ -111,6 +131,13 @@ Public Class FormTests
                    App.Invoke("pnlTreeLeftScroll_Scroll", F.pnlTreeLeftScroll, Nothing)
                End Sub)
         Assert.Equal(App.Ui(Function() F.pnlTreeLeftScroll.VerticalScroll.Value), App.Ui(Function() F.pnlTreeRightScroll.VerticalScroll.Value))
+
+        ' A wheel turn toward the user at the bottom keeps the other side at its bottom.
+        App.Ui(Sub()
+                   F.pnlTreeLeftScroll.VerticalScroll.Value = F.pnlTreeLeftScroll.VerticalScroll.Maximum
+                   GetType(Control).GetMethod("OnMouseWheel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F.treeListBOM, {New MouseEventArgs(MouseButtons.None, 0, 5, 5, -120)})
+               End Sub)
+        Assert.Equal(App.Ui(Function() F.pnlTreeRightScroll.VerticalScroll.Maximum), App.Ui(Function() F.pnlTreeRightScroll.VerticalScroll.Value))
     End Sub
 
     <Fact>
@@ -147,6 +174,11 @@ Public Class FormTests
         Assert.Equal("BOLT-M6", App.Ui(Function() tip.lblPartNo.Text))
         Assert.Contains("Qty: 40", texts(tip.FlowLeft))
         Assert.Contains("Qty: 32", texts(tip.FlowRight))
+
+        ' Showing it again releases the lines of the last time.
+        Dim shownBefore = App.Ui(Function() tip.FlowLeft.Controls(0))
+        App.Ui(Function() App.Invoke("SetupTooltip", AppFixture.NodeOf(F.treeListWO, "BOLT-M6")))
+        Assert.True(shownBefore.IsDisposed)
     End Sub
 
     <Fact>
@@ -178,9 +210,18 @@ Public Class FormTests
         App.Invoke("LaunchPOForItem", item)
         App.WaitUntil(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("PUR064GH: open purchase order P000200 in mode O"), 30)
 
+        ' A purchase order is opened under the company asked for. The launcher takes one request at a time.
+        Dim launcher = CType(GetType(F_Main).Assembly.GetType("BOM_WO_Compare.Sys100").GetField("bw", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ComponentModel.BackgroundWorker)
+        App.WaitUntil(Function() Not launcher.IsBusy, 30)
+        Sys100.LaunchPurchasing("XYZ", "P000200", F_Main.AccessLevel.View)
+        App.WaitUntil(Function() File.ReadAllText(log).Contains("PUR064GH: open purchase order P000200 in mode V (view only) for company XYZ"), 30)
+
+        ' The job's suffix and its order line reach the ERP as fields of their own.
+        Dim subItem = App.Ui(Function() F.BOM(AppFixture.NodeOf(F.treeListWO, "GASKET-22")("NodeID")))
         CType(App.Member("_userAccessJob"), Reflection.FieldInfo).SetValue(F, F_Main.AccessLevel.View)
-        App.Invoke("LaunchJobForItem", item)
-        App.WaitUntil(Function() File.ReadAllText(log).Contains("JB0010GI: open work order 000200-000 in mode V"), 30)
+        App.WaitUntil(Function() Not launcher.IsBusy, 30)
+        App.Invoke("LaunchJobForItem", subItem)
+        App.WaitUntil(Function() File.ReadAllText(log).Contains("JB0010GI: open work order 000200-001 in mode V (view only) for company ABC, order line 0"), 30)
         For Each rights In {"_userAccessPurch", "_userAccessJob"}
             CType(App.Member(rights), Reflection.FieldInfo).SetValue(F, F_Main.AccessLevel.NotSet)
         Next
@@ -198,5 +239,10 @@ Public Class FormTests
         App.Ui(Sub() App.Invoke("cboBOM_KeyDown", F.cboWO, New PreviewKeyDownEventArgs(Keys.Enter)))
         App.WaitUntilCompared()
         Assert.Equal("Comparing ASSY-200 to Job 000300-000", App.Ui(Function() F.lblTitle.Text))
+
+        ' Text typed into the job picker is no job: Enter keeps the compare shown.
+        App.Ui(Sub() F.cboWO.EditValue = "000999")
+        App.Ui(Sub() App.Invoke("cboBOM_KeyDown", F.cboWO, New PreviewKeyDownEventArgs(Keys.Enter)))
+        Assert.NotNull(F.TreeFormatter)
     End Sub
 End Class

@@ -1,12 +1,13 @@
 ' Stand-in for the ERP's report runner <ERP>\PLUGINS\GSSRL.exe, which M_BIR.RunReportlauncherPreProc
-' starts as `Shell("GSSRL.exe <GABBICALL launch file>")` (M_BIR.vb:96-218). The real runner renders a
+' starts as `Shell("""GSSRL.exe"" ""<GABBICALL launch file>""")` (M_BIR.vb:96-218). The real runner renders a
 ' BIR report (here BOMWOCOMPARE_4849.rpt); this one reads the launch file (COMPANYCODE, REPORTID,
 ' PARAM::RUNID, PARAM::ONLYCHANGES) and writes the Y_BOM_WO_COMPARE rows of that run - only the
 ' changed lines (HasChanges <> 0) when ONLYCHANGES is 1 - as a plain text report <launch file>.txt.
 Module Program
 
     Function Main(ByVal args As String()) As Integer
-        Dim launchFile As String = LocalPath(String.Join(" ", args).Trim.Trim(""""c))
+        ' The launch file is the one argument.
+        Dim launchFile As String = LocalPath(args(0))
         LoadLibrariesBesideExe()
         Try
             Dim lf = ReadKeyFile(launchFile)

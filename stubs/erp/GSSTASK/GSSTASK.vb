@@ -24,13 +24,9 @@ Module Program
                     Say("PUR064GH: open purchase order " & GetKey(js, "PO").Trim & " in mode " &
                         ModeText(GetKey(js, "MODE")) & " for company " & GetKey(js, "CMPNY").Trim)
                 Case "JB0010GI"
-                    ' The caller writes "WORK-ORDER::000123WO-SUFFIX::004" on one line (Sys100.vb:200).
-                    Dim wo As String = GetKey(js, "WORK-ORDER")
-                    Dim sfx As String = GetKey(js, "WO-SUFFIX")
-                    Dim i As Integer = wo.IndexOf("WO-SUFFIX::", StringComparison.OrdinalIgnoreCase)
-                    If i >= 0 Then sfx = wo.Substring(i + 11) : wo = wo.Substring(0, i)
-                    Say("JB0010GI: open work order " & wo.Trim & "-" & sfx.Trim & " in mode " &
-                        ModeText(GetKey(js, "SWITCH")) & " for company " & GetKey(js, "CMPNY").Trim)
+                    Say("JB0010GI: open work order " & GetKey(js, "WORK-ORDER").Trim & "-" & GetKey(js, "WO-SUFFIX").Trim &
+                        " in mode " & ModeText(GetKey(js, "SWITCH")) & " for company " & GetKey(js, "CMPNY").Trim &
+                        ", order line " & GetKey(js, "ORDER-LINE").Trim)
                 Case Else
                     Say("GSSTASK: program '" & prog & "' is not available here")
                     Return 2

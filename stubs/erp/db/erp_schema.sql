@@ -14,8 +14,7 @@
 --   - for the ODBC/SQL-Server flavoured date expression of F_Main.2.vb:247-249 and BOM.vb:1005-1013: operator
 --     text + text (concatenation), function Convert(text, SQL_DATE) and the dummy column JOB_HEADER.SQL_DATE
 --     that lets the bare word SQL_DATE resolve;
---   - operator character = integer, for "SEQ = 10" in the WHERE clauses of BOMNode.LoadDBValues;
---   - PO_LINES.SEQ (generated, = SEQUENCE), for the "Seq=" of the status query's last subquery.
+--   - operator character = integer, for "SEQ = 10" in the WHERE clauses of BOMNode.LoadDBValues.
 
 -- ---------------------------------------------------------------------------------------------------------
 -- Compat objects
@@ -152,10 +151,6 @@ CREATE TABLE PO_LINES (
     JOB              CHAR(6)       NOT NULL DEFAULT '',
     SUFFIX           CHAR(3)       NOT NULL DEFAULT '',
     SEQUENCE         CHAR(6)       NOT NULL DEFAULT '',
-    -- compat: the status query (BOMFields.vb:78-80) filters its last PO_Lines subquery on "Seq=" where the
-    -- others say "Sequence="; without this column "Seq" would bind to the outer Job_Operations.SEQ and
-    -- match every PO line of the job suffix ("more than one row returned by a subquery").
-    SEQ              CHAR(6)       GENERATED ALWAYS AS (SEQUENCE) STORED,
     SHIP_DATE_L      CHAR(6)       NOT NULL DEFAULT '000000', -- MMDDYY of the last shipment, '000000' = none
     QTY_ORDER        NUMERIC(12,4) NOT NULL DEFAULT 0,
     QTY_RECEIVED     NUMERIC(12,4) NOT NULL DEFAULT 0,

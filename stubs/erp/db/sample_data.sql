@@ -7,6 +7,7 @@
 --   HOUSING-20 Pump housing      0010 CASTING-21 1 EA M, 0020 GASKET-22 2 EA M, 0030 WC-MACH 0.25 HR L
 --   ASSY-200   Valve assembly    0010 VALVE-BODY 1 EA M, 0020 SEAL-KIT 1 KT M, 0030 WC-ASSY 0.2 HR L
 --   ASSY-300   Bracket assembly  0010 BRACKET-31 2 EA M, 0020 BOLT-M6 4 EA M, 0030 WC-WELD 0.3 HR L (no job)
+--   ASSY-400   Frame             0010 BRACKET-31 4 EA M (no BOM_ENG row, so not in the BOM list)
 --
 -- Open jobs (JOB_HEADER / JOB_OPERATIONS; quantities are totals for the job) against their BOMs:
 --   000123/000 ASSY-1 x10 (2 done)  PART-A 2 EA                     = BOM; PO open, not shipped
@@ -22,6 +23,8 @@
 --   000300/000 ASSY-200 x3          VALVE-BODY 3 EA                 = BOM; PO open, not shipped
 --                                   SEAL-KIT 3 KT                   = BOM; no PO, in process
 --                                   WC-ASSY 1.0 HR (L)              quantity differs (BOM 0.6)
+--                                   SEAL-KIT 1 KT at SEQ 000040     a second line of a part the BOM has once
+--   000400/000 ASSY-400 x2          (no operations)                 its part has no BOM in the BOM list
 -- Not in the job list: 000099 (closed, DATE_CLOSED set) and 000098 (all completed, QTY_OPEN 0).
 
 INSERT INTO BOM_MSTR (PARENT, SEQUENCE_BOM, PART, QTY_PER, UM, LMO, DATE_LAST_CHG, TIME_LAST_CHG) VALUES
@@ -44,7 +47,9 @@ INSERT INTO BOM_MSTR (PARENT, SEQUENCE_BOM, PART, QTY_PER, UM, LMO, DATE_LAST_CH
     ('ASSY-300',   '0000', '',           0,    '',   '',  '20250505', '16450000'),
     ('ASSY-300',   '0010', 'BRACKET-31', 2,    'EA', 'M', '20250505', '16450000'),
     ('ASSY-300',   '0020', 'BOLT-M6',    4,    'EA', 'M', '20250505', '16450000'),
-    ('ASSY-300',   '0030', 'WC-WELD',    0.3,  'HR', 'L', '20250505', '16450000');
+    ('ASSY-300',   '0030', 'WC-WELD',    0.3,  'HR', 'L', '20250505', '16450000'),
+    ('ASSY-400',   '0000', '',           0,    '',   '',  '20250601', '08000000'),
+    ('ASSY-400',   '0010', 'BRACKET-31', 4,    'EA', 'M', '20250601', '08000000');
 
 INSERT INTO BOM_ENG (PART, DESCRIPTION) VALUES
     ('ASSY-1',     'Top assembly'),
@@ -98,7 +103,8 @@ INSERT INTO JOB_HEADER (JOB, SUFFIX, PART, DESCRIPTION, LOCATION, QTY_ORDER, QTY
     ('000200', '001', 'HOUSING-20', 'Pump housing',   '01',  5, 0, '090125', '000000'),
     ('000300', '000', 'ASSY-200',   'Valve assembly', '01',  3, 0, '103025', '000000'),
     ('000099', '000', 'ASSY-1',     'Top assembly',   '01',  4, 4, '010224', '010524'),
-    ('000098', '000', 'ASSY-200',   'Valve assembly', '01',  2, 2, '020324', '000000');
+    ('000098', '000', 'ASSY-200',   'Valve assembly', '01',  2, 2, '020324', '000000'),
+    ('000400', '000', 'ASSY-400',   'Frame',          '01',  2, 0, '111525', '000000');
 
 INSERT INTO JOB_OPERATIONS (JOB, SUFFIX, SEQ, PART, DESCRIPTION, LMO, HOURS_ESTIMATED, UM, LOCATION) VALUES
     ('000123', '000', '000010', 'PART-A',     'Part A',                'M',  2,    'EA', '01'),
@@ -113,6 +119,7 @@ INSERT INTO JOB_OPERATIONS (JOB, SUFFIX, SEQ, PART, DESCRIPTION, LMO, HOURS_ESTI
     ('000300', '000', '000010', 'VALVE-BODY', 'Valve body',            'M',  3,    'EA', '01'),
     ('000300', '000', '000020', 'SEAL-KIT',   'Seal kit',              'M',  3,    'KT', '01'),
     ('000300', '000', '000030', 'WC-ASSY',    'Assembly labour',       'L',  1,    'HR', '01'),
+    ('000300', '000', '000040', 'SEAL-KIT',   'Seal kit',              'M',  1,    'KT', '01'),
     ('000099', '000', '000010', 'PART-A',     'Part A',                'M',  0.8,  'EA', '01'),
     ('000098', '000', '000010', 'VALVE-BODY', 'Valve body',            'M',  2,    'EA', '01');
 

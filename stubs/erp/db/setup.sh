@@ -114,6 +114,9 @@ END \$\$;
 ALTER ROLE $(ident "$db_user") LOGIN PASSWORD '$db_pass';
 DROP DATABASE IF EXISTS $(ident "$company_db") WITH (FORCE);
 CREATE DATABASE $(ident "$company_db") OWNER $(ident "$db_user");
+-- An empty company ZZZ under the underscore name only, which the program falls back to.
+DROP DATABASE IF EXISTS "GLOBAL_ZZZ" WITH (FORCE);
+CREATE DATABASE "GLOBAL_ZZZ" OWNER $(ident "$db_user");
 SQL
     if [ "$common_db" != "$company_db" ]; then
         cat <<SQL
