@@ -11,7 +11,7 @@
 --   resolve to the select-list alias); it is generated as QTY_ORDER - QTY_COMPLETED.
 -- * BOM_MSTR.DATE_LAST_CHG / TIME_LAST_CHG are NOT NULL text: BOM.vb:348 concatenates them with +.
 -- * Compat objects, so that the program's SQL runs unchanged:
---   - for the ODBC/SQL-Server flavoured date expression of F_Main.2.vb:247-249 and BOM.vb:1005-1013: operator
+--   - for the ODBC/SQL-Server flavoured date expression of F_Main.Startup.vb (GetJobList) and BOM.vb:1005-1013: operator
 --     text + text (concatenation), function Convert(text, SQL_DATE) and the dummy column JOB_HEADER.SQL_DATE
 --     that lets the bare word SQL_DATE resolve;
 --   - operator character = integer, for "SEQ = 10" in the WHERE clauses of BOMNode.LoadDBValues.
