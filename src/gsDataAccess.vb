@@ -1468,21 +1468,21 @@ Public Class gsDataAccess
     ''' <returns ></returns>
     ''' <remarks></remarks>
     Public Function GetDBDictionary(Of t1, t2)(ByVal query As String, Optional ByVal oDefaultValue As t2 = Nothing) As Dictionary(Of t1, t2)
-        Dim geoDict As New Dictionary(Of t1, t2)
+        Dim dbDict As New Dictionary(Of t1, t2)
         Dim dt As New DataTable
         Try
             dt = GetData(query)
             For Each row As DataRow In dt.Rows
                 If oDefaultValue IsNot Nothing AndAlso row.Item(1) Is DBNull.Value Then
-                    geoDict.Add(row.Item(0), oDefaultValue)
+                    dbDict.Add(row.Item(0), oDefaultValue)
                 Else
-                    geoDict.Add(row.Item(0), row.Item(1))
+                    dbDict.Add(row.Item(0), row.Item(1))
                 End If
             Next
         Finally
             Call gsDataAccess.FlushDataTable(dt)
         End Try
-        Return geoDict
+        Return dbDict
     End Function
 
     ''' <summary>
@@ -1714,12 +1714,12 @@ Public Class gsDataAccess
         File2String = ""
 
         'Declare objects
-        Dim oSR As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
+        Dim oEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
 
         Try 'Win1252 used for excel Files Is Used for Excel File (or Min )
 
             'Read the whole file
-            File2String = System.IO.File.ReadAllText(sPath, oSR)
+            File2String = System.IO.File.ReadAllText(sPath, oEncoding)
 
         Catch ex As Exception
             MsgBox("Error in FiletoString: " & ex.Message)
