@@ -89,10 +89,10 @@ Public Class BOM
     ReadOnly Property Nodes As List(Of BOMNode)
         Get
             Dim listNodes As New List(Of BOMNode)
-            For Each ds As Dictionary(Of String, Dictionary(Of Integer, Dictionary(Of Integer, BOMNode))) In _dictBOMNodes.Values
-                For Each dsb As Dictionary(Of Integer, Dictionary(Of Integer, BOMNode)) In ds.Values
-                    For Each dsd As Dictionary(Of Integer, BOMNode) In dsb.Values
-                        listNodes.AddRange(dsd.Values)
+            For Each dictParents As Dictionary(Of String, Dictionary(Of Integer, Dictionary(Of Integer, BOMNode))) In _dictBOMNodes.Values
+                For Each dictSequences As Dictionary(Of Integer, Dictionary(Of Integer, BOMNode)) In dictParents.Values
+                    For Each dictSuffixes As Dictionary(Of Integer, BOMNode) In dictSequences.Values
+                        listNodes.AddRange(dictSuffixes.Values)
                     Next
                 Next
             Next
@@ -139,10 +139,10 @@ Public Class BOM
     ReadOnly Property TotalNumberOfParts As Integer
         Get
             Dim iCount = 0
-            For Each ds As Dictionary(Of String, Dictionary(Of Integer, Dictionary(Of Integer, BOMNode))) In _dictBOMNodes.Values
-                For Each dsb As Dictionary(Of Integer, Dictionary(Of Integer, BOMNode)) In ds.Values
-                    For Each dsd As Dictionary(Of Integer, BOMNode) In dsb.Values
-                        For Each row As BOMNode In dsd.Values
+            For Each dictParents As Dictionary(Of String, Dictionary(Of Integer, Dictionary(Of Integer, BOMNode))) In _dictBOMNodes.Values
+                For Each dictSequences As Dictionary(Of Integer, Dictionary(Of Integer, BOMNode)) In dictParents.Values
+                    For Each dictSuffixes As Dictionary(Of Integer, BOMNode) In dictSequences.Values
+                        For Each thisNode As BOMNode In dictSuffixes.Values
                             iCount += 1
                         Next
                     Next
@@ -329,12 +329,12 @@ Public Class BOM
     ''' change stamp. A part reached through several parents is queried once, and a cycle cannot
     ''' loop forever. Blank PART values are not followed.
     ''' </summary>
-    Private Function GetNeedsCoreUpdate(ByVal dCreate As Date, ByVal bOMPartRev As String) As Boolean
+    Private Function GetNeedsCoreUpdate(ByVal dCreate As Date, ByVal BOMPartRev As String) As Boolean
 
         Dim dMostRecentChange As New Date
         Dim lParts As New List(Of String)
         Dim qParts As New Queue(Of String)
-        qParts.Enqueue(bOMPartRev)
+        qParts.Enqueue(BOMPartRev)
         Do
             Dim partRev As String = qParts.Dequeue
             lParts.Add(partRev)
@@ -551,11 +551,11 @@ Public Class BOM
 
         For iCounter As Integer = 0 To _dictBOMNodes.Count - 1
 
-            Dim partRevs As Dictionary(Of String, Dictionary(Of Integer, Dictionary(Of Integer, BOMNode))) = _dictBOMNodes.Values(iCounter)
+            Dim dictParents As Dictionary(Of String, Dictionary(Of Integer, Dictionary(Of Integer, BOMNode))) = _dictBOMNodes.Values(iCounter)
 
-            For Each descendantChildSuffix As Dictionary(Of Integer, Dictionary(Of Integer, BOMNode)) In partRevs.Values
-                For Each partRevSeq As Dictionary(Of Integer, BOMNode) In descendantChildSuffix.Values
-                    For Each descendantNode As BOMNode In partRevSeq.Values
+            For Each dictSequences As Dictionary(Of Integer, Dictionary(Of Integer, BOMNode)) In dictParents.Values
+                For Each dictSuffixes As Dictionary(Of Integer, BOMNode) In dictSequences.Values
+                    For Each descendantNode As BOMNode In dictSuffixes.Values
 
                         If descendantNode Is parentNode Then
                             Continue For
@@ -1095,38 +1095,38 @@ Public Class BOM
         Dim adapter As Data.Common.DbDataAdapter = Nothing
         Dim ds As DataSet = daCon.GetDataSet("Select top 0 * from Y_BOM_WO_COMPARE order by RunID Desc", adapter)
         Dim iLineID As Integer = 0
-        For Each partRevSeq As BOMNode In Me.Nodes
+        For Each thisNode As BOMNode In Me.Nodes
 
             'We're going to create a row for each node.
 
             Dim row As DataRow = ds.Table.NewRow
             row("RunID") = iRunID
             row("LineID") = iLineID
-            row("HasChanges") = partRevSeq.HasCompareDifferences
-            row("LMO") = partRevSeq.PropertiesPreferred(FieldCols.LMO)
-            row("RequiredQty") = If(partRevSeq.PropertiesBOM IsNot Nothing, partRevSeq.PropertiesBOM(FieldCols.Quantity), 0)
-            row("UM") = partRevSeq.PropertiesPreferred(FieldCols.UM)
-            row("Source") = partRevSeq.PropertiesPreferred(FieldCols.Source)
-            row("Description") = If(partRevSeq.PropertiesBOM IsNot Nothing, partRevSeq.PropertiesBOM(FieldCols.Description), "")
+            row("HasChanges") = thisNode.HasCompareDifferences
+            row("LMO") = thisNode.PropertiesPreferred(FieldCols.LMO)
+            row("RequiredQty") = If(thisNode.PropertiesBOM IsNot Nothing, thisNode.PropertiesBOM(FieldCols.Quantity), 0)
+            row("UM") = thisNode.PropertiesPreferred(FieldCols.UM)
+            row("Source") = thisNode.PropertiesPreferred(FieldCols.Source)
+            row("Description") = If(thisNode.PropertiesBOM IsNot Nothing, thisNode.PropertiesBOM(FieldCols.Description), "")
 
             ' One inventory query per node. With no match, OnHand and Bin stay empty.
-            Dim ds2 As DataSet = daCon.GetDataSet(
-                "select QTY_ONHAND, BIN from INVENTORY_MSTR where PART='" & partRevSeq.PartRev(BOMNode.Source.Preferred)?.Replace("'", "''") &
-                "' and LOCATION='" & partRevSeq.Location(BOMNode.Source.Preferred)?.Replace("'", "''") & "'")
-            If ds2.Table.Rows.Count > 0 Then
-                row("OnHand") = ds2.Table.Rows(0)("QTY_ONHAND")
-                row("Bin") = ds2.Table.Rows(0)("BIN")
+            Dim dsInventory As DataSet = daCon.GetDataSet(
+                "select QTY_ONHAND, BIN from INVENTORY_MSTR where PART='" & thisNode.PartRev(BOMNode.Source.Preferred)?.Replace("'", "''") &
+                "' and LOCATION='" & thisNode.Location(BOMNode.Source.Preferred)?.Replace("'", "''") & "'")
+            If dsInventory.Table.Rows.Count > 0 Then
+                row("OnHand") = dsInventory.Table.Rows(0)("QTY_ONHAND")
+                row("Bin") = dsInventory.Table.Rows(0)("BIN")
             End If
 
-            If partRevSeq.PropertiesWO IsNot Nothing Then
-                row("WOQty") = partRevSeq.PropertiesWO(FieldCols.Quantity)
-                row("WOSfx") = partRevSeq.PropertiesWO(FieldCols.Suffix)
-                row("PO") = If( partRevSeq.PropertiesWO.ContainsKey(FieldCols.PO),
-                    partRevSeq.PropertiesWO(FieldCols.PO), "")
-                row("Sequence") = partRevSeq.PropertiesWO(FieldCols.Sequence)
-                If partRevSeq.PropertiesWO.ContainsKey(FieldCols.Status) Then
+            If thisNode.PropertiesWO IsNot Nothing Then
+                row("WOQty") = thisNode.PropertiesWO(FieldCols.Quantity)
+                row("WOSfx") = thisNode.PropertiesWO(FieldCols.Suffix)
+                row("PO") = If( thisNode.PropertiesWO.ContainsKey(FieldCols.PO),
+                    thisNode.PropertiesWO(FieldCols.PO), "")
+                row("Sequence") = thisNode.PropertiesWO(FieldCols.Sequence)
+                If thisNode.PropertiesWO.ContainsKey(FieldCols.Status) Then
                     ' Status codes outside 0 to 3 leave Status unset.
-                    Select Case partRevSeq.PropertiesWO(FieldCols.Status)
+                    Select Case thisNode.PropertiesWO(FieldCols.Status)
                         Case 0
                             If row("PO") <> "" Then
                                 row("Status") = "No PO"
