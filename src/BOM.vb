@@ -412,7 +412,6 @@ Public Class BOM
                 Next
                 thisRow.ValidateRowBOM()
 
-                Dim sPart = thisRow.PropertiesPreferred(FieldCols.PartNo)
                 AddRow(thisRow)
 
             End If

@@ -204,7 +204,6 @@ Public Class BOMNode
                 ' ancestor has no BOM part number, the node counts as not in the BOM. Every
                 ' ancestor ID must resolve to a row through the table's primary key.
                 Do While Not iParentID = -1
-                    Dim drNode As DataRow = _bom.Table.Rows.Find(iParentID)
                     If gssTools.IsNullOrNothing(_bom.Table.Rows.Find(iParentID)(BOMHelper.FieldCols.PartNo.ToString & Source.BOM.ToString)) Then
                         isOrphanParent = True
                         Exit Do
@@ -227,7 +226,6 @@ Public Class BOMNode
                 Dim isOrphanParent As Boolean
                 Dim iParentID As Integer = ParentID
                 Do While Not iParentID = -1
-                    Dim drNode As DataRow = _bom.Table.Rows.Find(iParentID)
                     If gssTools.IsNullOrNothing(_bom.Table.Rows.Find(iParentID)(BOMHelper.FieldCols.PartNo.ToString & Source.WO.ToString)) Then
                         isOrphanParent = True
                         Exit Do
@@ -388,7 +386,6 @@ Public Class BOMNode
                                 ' The part number is passed through BOM.GetPart before it is
                                 ' stored.
                                 Dim PartNo As String = BOM.GetPart(oValue, True)
-                                Dim PartRev As String = BOM.GetRev(oValue, True)
 
                                 ' Values are added only to a side that lacks the field. Existing
                                 ' file or work-order values are never overwritten.
