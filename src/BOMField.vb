@@ -24,7 +24,7 @@ Public Class BOMField
     Private _default As Object              'default value
     Private _maxLength As Integer = Integer.MaxValue        'maximum length of the value
     Private _required As Boolean = False
-    Private _bomField As DatabaseField
+    Private _databaseField As DatabaseField
     Private _caption As String
     Private _Visibility As VisibilityOption
     Private _OrderIndex As Integer
@@ -49,7 +49,7 @@ Public Class BOMField
                    TooltipVisibility As Boolean,
                    ShowOnDetails As Boolean,
                    UsedInCompare As Boolean,
-Optional BOMField As DatabaseField = Nothing,
+Optional databaseField As DatabaseField = Nothing,
 Optional maxLength As Integer = Integer.MaxValue,
 Optional FormatType As FormatType = Nothing,
 Optional FormatString As String = Nothing,
@@ -80,7 +80,7 @@ Optional ExpandToFill As Boolean = False)
         Me._default = defaultValue
         Me._maxLength = maxLength
         Me._required = Required
-        Me._bomField = BOMField
+        Me._databaseField = databaseField
         Me._caption = caption
     End Sub
 
@@ -125,12 +125,12 @@ Optional ExpandToFill As Boolean = False)
     End Property
 
     ''' <summary>
-    ''' Returns the DatabaseField passed as BOMField; this is Nothing when that optional argument
+    ''' Returns the DatabaseField passed as databaseField; this is Nothing when that optional argument
     ''' was omitted.
     ''' </summary>
     Public ReadOnly Property DatabaseField As DatabaseField
         Get
-            Return Me._bomField
+            Return Me._databaseField
         End Get
     End Property
 
