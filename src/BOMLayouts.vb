@@ -56,7 +56,7 @@ Public Class BOMLayouts
     ''' each layout's visible index boundaries in RightColumn.
     ''' </summary>
     Sub GenerateLayouts()
-        For Each l As Integer In [Enum].GetValues(GetType(Layouts))
+        For Each iLayout As Integer In [Enum].GetValues(GetType(Layouts))
             ' A new document is built for each layout because AddColumn appends into it. Reusing
             ' one document would stack both layouts' columns into the second file.
             Dim XMLTemplate As XMLTemplate = GetXMLTemplate()
@@ -64,10 +64,10 @@ Public Class BOMLayouts
 
             ' The layout name is the enum member name plus "BOM2WO", for example
             ' "DualDetailWOBOM2WO". It is also the file name.
-            Dim LayoutName As String = [Enum].GetName(GetType(Layouts), l) & "BOM2WO"
-            ' NotSet has no RowVisibility entry. This skip must stay ahead of any RowVisibility(l)
+            Dim LayoutName As String = [Enum].GetName(GetType(Layouts), iLayout) & "BOM2WO"
+            ' NotSet has no RowVisibility entry. This skip must stay ahead of any RowVisibility(iLayout)
             ' lookup, or the lookup throws KeyNotFoundException.
-            If l = Layouts.NotSet Then
+            If iLayout = Layouts.NotSet Then
                 Continue For
             End If
 
@@ -81,47 +81,47 @@ Public Class BOMLayouts
 
             ' Dictionary.Add throws on a duplicate key, so GenerateLayouts can run only once per
             ' instance. A second call fails here before any file is written.
-            RightColumn.Add(l, New List(Of Integer))
+            RightColumn.Add(iLayout, New List(Of Integer))
 
-            Dim bom_idx As Integer = 0
+            Dim visible_idx As Integer = 0
             Dim idx As Integer = 1
             For Each field In bom_fields
                 ' A column is shown only when the field allows the BOM side and the layout shows
                 ' BOM rows. Otherwise it is still written, hidden with VisibleIndex -1, so every
                 ' layout lists the same set of columns.
-                If (field.Visibility = BOMField.VisibilityOption.Both OrElse field.Visibility = BOMField.VisibilityOption.BOM) AndAlso (RowVisibility(l) = RowVis.Both OrElse RowVisibility(l) = RowVis.BOM) Then
+                If (field.Visibility = BOMField.VisibilityOption.Both OrElse field.Visibility = BOMField.VisibilityOption.BOM) AndAlso (RowVisibility(iLayout) = RowVis.Both OrElse RowVisibility(iLayout) = RowVis.BOM) Then
                     ' FieldName and Name are the field code plus "BOM". The grid binds this column
                     ' by that name.
-                    AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 0, True, field.Caption, field.FieldCode.ToString & "BOM", field.FieldCode.ToString & "BOM", Nothing, bom_idx, field.FormatType, field.FormatString)
-                    bom_idx += 1
+                    AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 0, True, field.Caption, field.FieldCode.ToString & "BOM", field.FieldCode.ToString & "BOM", Nothing, visible_idx, field.FormatType, field.FormatString)
+                    visible_idx += 1
                 Else
                     AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 0, False, field.Caption, field.FieldCode.ToString & "BOM", field.FieldCode.ToString & "BOM", Nothing, -1, field.FormatType, field.FormatString)
                 End If
                 idx += 1
             Next
 
-            ' Records the last VisibleIndex used so far, or -1 if nothing has been shown. bom_idx
+            ' Records the last VisibleIndex used so far, or -1 if nothing has been shown. visible_idx
             ' is not reset between the BOM and WO loops, so visible indexes run on without gaps.
             ' For example, DualDetailBOM with 5 BOM-visible fields stores 4 here and 4 again after
             ' the WO loop. DualDetailWO stores -1 here and, with 3 WO-visible fields, 2 after.
-            RightColumn(l).Add(bom_idx - 1)
+            RightColumn(iLayout).Add(visible_idx - 1)
 
             For Each field In wo_fields
-                If (field.Visibility = BOMField.VisibilityOption.Both OrElse field.Visibility = BOMField.VisibilityOption.WO) AndAlso (RowVisibility(l) = RowVis.Both OrElse RowVisibility(l) = RowVis.WO) Then
-                    AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 0, True, field.Caption, field.FieldCode.ToString & "WO", field.FieldCode.ToString & "WO", Nothing, bom_idx, field.FormatType, field.FormatString)
-                    bom_idx += 1
+                If (field.Visibility = BOMField.VisibilityOption.Both OrElse field.Visibility = BOMField.VisibilityOption.WO) AndAlso (RowVisibility(iLayout) = RowVis.Both OrElse RowVisibility(iLayout) = RowVis.WO) Then
+                    AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 0, True, field.Caption, field.FieldCode.ToString & "WO", field.FieldCode.ToString & "WO", Nothing, visible_idx, field.FormatType, field.FormatString)
+                    visible_idx += 1
                 Else
                     AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 0, False, field.Caption, field.FieldCode.ToString & "WO", field.FieldCode.ToString & "WO", Nothing, -1, field.FormatType, field.FormatString)
                 End If
                 idx += 1
             Next
 
-            RightColumn(l).Add(bom_idx - 1)
+            RightColumn(iLayout).Add(visible_idx - 1)
 
             ' The blank column sits on RowIndex 1, below the field columns. It is visible at the
             ' next free VisibleIndex. The hidden key columns use RowIndex 2. More than one row per
             ' band depends on AllowBandColumnsMultiRow being set in GetXMLTemplate.
-            AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 1, True, "", "colBlank", "colBlank", Nothing, bom_idx, DevExpress.Utils.FormatType.None, Nothing)
+            AddColumn(XMLTemplate.ColumnsNode, XMLTemplate.Band1ColumnsNode, idx, 1, True, "", "colBlank", "colBlank", Nothing, visible_idx, DevExpress.Utils.FormatType.None, Nothing)
 
             ' "ID" and "PARENTID" must match KeyFieldName and ParentFieldName set in
             ' GetXMLTemplate, because the tree builds its hierarchy from them.
@@ -142,7 +142,7 @@ Public Class BOMLayouts
             LayoutFilePath = IO.Path.Combine(M_FILEIO.GetDebugDir, LayoutName & ".xml")
             ' XmlDocument.Save overwrites an existing file of the same name.
             XMLTemplate.XMLFile.Save(LayoutFilePath)
-            LayoutFiles.Add(l, LayoutFilePath)
+            LayoutFiles.Add(iLayout, LayoutFilePath)
         Next
 
     End Sub
@@ -203,11 +203,11 @@ Public Class BOMLayouts
         AppendProperty(RootXMLNode, "2", New AttributeObject("name", "FixedLineWidth"))
 
         '8 define non-field column
-        Dim field_count As Integer = 8
+        Dim column_count As Integer = 8
         For Each field In BOMFields.Fields.Values
-            field_count += 2
+            column_count += 2
         Next
-        Dim ColsNode As XmlElement = AppendProperty(RootXMLNode, Nothing, New AttributeObject("name", "Columns"), New AttributeObject("iskey", "true"), New AttributeObject("value", field_count.ToString))
+        Dim ColsNode As XmlElement = AppendProperty(RootXMLNode, Nothing, New AttributeObject("name", "Columns"), New AttributeObject("iskey", "true"), New AttributeObject("value", column_count.ToString))
         'Cols example:
         'how many columns?
         '<property name="Columns" iskey="true" value="36">
@@ -320,12 +320,12 @@ Public Class BOMLayouts
 
         Dim band1Node As XmlElement = AppendProperty(bandsNode, Nothing, New AttributeObject("name", "Item1"), New AttributeObject("isnull", "true"), New AttributeObject("iskey", "true"))
         ' A child band count of zero, so the columns belong directly to this band.
-        Dim NodeColumns As XmlElement = AppendProperty(band1Node, Nothing, New AttributeObject("name", "Bands"), New AttributeObject("iskey", "true"), New AttributeObject("value", "0"))
+        Dim band1BandsNode As XmlElement = AppendProperty(band1Node, Nothing, New AttributeObject("name", "Bands"), New AttributeObject("iskey", "true"), New AttributeObject("value", "0"))
         AppendProperty(band1Node, "1040", New AttributeObject("name", "Width"))
         AppendProperty(band1Node, "TreeListBand1", New AttributeObject("name", "Name"))
         AppendProperty(band1Node, "One Band to Rule Them All", New AttributeObject("name", "Caption"))
         ' Same count as the top-level Columns node, since the band lists every column item.
-        Dim band1Cols As XmlElement = AppendProperty(band1Node, Nothing, New AttributeObject("name", "Columns"), New AttributeObject("iskey", "true"), New AttributeObject("value", field_count.ToString))
+        Dim band1Cols As XmlElement = AppendProperty(band1Node, Nothing, New AttributeObject("name", "Columns"), New AttributeObject("iskey", "true"), New AttributeObject("value", column_count.ToString))
 
 
         AppendProperty(RootXMLNode, Nothing, New AttributeObject("name", "FormatConditions"), New AttributeObject("iskey", "true"), New AttributeObject("value", "0"))
