@@ -201,7 +201,6 @@ Public Module M_FILEIO
     ''' </summary>
     Public Function ParseCSVFile(sFile As String) As List(Of String())
         Dim FullCSV As New List(Of String())
-        Dim row As String()
         Using MyReader As New TextFieldParser(sFile)
             MyReader.TextFieldType = FieldType.Delimited
             MyReader.Delimiters = New String() {","}
@@ -209,9 +208,8 @@ Public Module M_FILEIO
             MyReader.HasFieldsEnclosedInQuotes = True
             While Not MyReader.EndOfData
                 Try
-                    row = MyReader.ReadFields()
+                    FullCSV.Add(MyReader.ReadFields())
                     ' MyReader reads in each line 
-                    FullCSV.Add(row)
                 Catch ex As MalformedLineException
                     ' if line isn't formatted correctly, this exception is thrown
                 End Try
@@ -589,8 +587,7 @@ Public Module M_FILEIO
     ''' Always returns False, so every "If InIDE() Then Stop" in this module is inert.
     ''' </summary>
     Public Function InIDE() As Boolean
-        Dim bResult As Boolean = False
-        Return bResult
+        Return False
     End Function
 
     Public Sub IDEStop()

@@ -737,12 +737,10 @@ Public Module M_LoggingHelper
 
         Dim debugVal As Integer = 0
 
-        Dim intRelaunchVal As Integer = appDebug
-
         ' Only a launch-file value of exactly 1 turns on full logging. 999 is above every
         ' DebugLevelType, so all lines pass. Any other value, including 2, gives 0, which lets
         ' through only ErrorNotCritical and ErrorCritical.
-        If (intRelaunchVal = 1) Then debugVal = 999
+        If (appDebug = 1) Then debugVal = 999
 
         Return debugVal
 
