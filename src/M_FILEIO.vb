@@ -8,7 +8,7 @@ Public Module M_FILEIO
 
 
 #Region " Delegating Methods "
-    Private Sub DLFIO(ByVal description As String, Optional debugLevel As Integer = 200, Optional ByVal memberName As String = "")
+    Private Sub DLFIO(ByVal description As String, Optional debugLevel As Integer = DebugLevelType.InfoImportant, Optional ByVal memberName As String = "")
         DL(description, debugLevel, , memberName, "M_FileIO")
     End Sub
 
