@@ -76,18 +76,18 @@ Public Module M_FILEIO
     ''' </summary>
     Public Function LockFileNumber(sFile As String) As Integer
         Try
-            Dim iHWND As Integer
-            iHWND = FreeFile()
-            FileOpen(iHWND, sFile, OpenMode.Output, , OpenShare.LockReadWrite)
-            LockFileNumber = iHWND
+            Dim iFileNumber As Integer
+            iFileNumber = FreeFile()
+            FileOpen(iFileNumber, sFile, OpenMode.Output, , OpenShare.LockReadWrite)
+            LockFileNumber = iFileNumber
         Catch ex As Exception
             LockFileNumber = -1
         End Try
     End Function
-    Public Function TryKillLockedFile(sFile As String, iHwnd As Integer) As Boolean
+    Public Function TryKillLockedFile(sFile As String, iFileNumber As Integer) As Boolean
         Try
             Try
-                FileClose(iHwnd)
+                FileClose(iFileNumber)
             Catch ex As Exception
             End Try
 
@@ -113,11 +113,11 @@ Public Module M_FILEIO
     ''' FreeFile may hand it out again. Errors propagate to the caller.
     ''' </summary>
     Public Function TryOpenFile(sFile As String) As Integer
-        Dim iHwnd As Integer = FreeFile()
+        Dim iFileNumber As Integer = FreeFile()
         DeleteFile(sFile)
-        FileOpen(iHwnd, sFile, OpenMode.Output)
-        FileClose(iHwnd)
-        Return iHwnd
+        FileOpen(iFileNumber, sFile, OpenMode.Output)
+        FileClose(iFileNumber)
+        Return iFileNumber
     End Function
     ''' <summary>
     ''' Any failure to open the file exclusively, including access denied, is reported as in use. A
@@ -389,12 +389,12 @@ Public Module M_FILEIO
     ''' under %Temp%.
     ''' </summary>
     Public Function GetDebugDir() As String
-        Dim sFile As String = System.Environment.GetEnvironmentVariable("GSSTEMP")
-        If String.IsNullOrWhiteSpace(sFile) OrElse Not TryMakeDir(sFile) Then
-            sFile = System.Environment.GetEnvironmentVariable("Temp") & "\GSS"
-            TryMakeDir(sFile)
+        Dim sDir As String = System.Environment.GetEnvironmentVariable("GSSTEMP")
+        If String.IsNullOrWhiteSpace(sDir) OrElse Not TryMakeDir(sDir) Then
+            sDir = System.Environment.GetEnvironmentVariable("Temp") & "\GSS"
+            TryMakeDir(sDir)
         End If
-        Return sFile
+        Return sDir
     End Function
 
     Public Function TryMakeDir(sDir As String) As Boolean
@@ -526,16 +526,16 @@ Public Module M_FILEIO
         Try
             Dim sPath As String = String.Format("{0}\{1}[[INC]]", FDir(sDir), sPattern)
             If sExt.Trim <> "" Then sPath &= "." & sExt
-            Dim InitialPath As String = Replace(sPath, "[[INC]]", "")
+            Dim sCandidatePath As String = Replace(sPath, "[[INC]]", "")
             Dim i As Integer = 0
-            While FileExists(InitialPath)
-                If bDelete AndAlso DeleteFile(InitialPath) Then Exit While
+            While FileExists(sCandidatePath)
+                If bDelete AndAlso DeleteFile(sCandidatePath) Then Exit While
                 i += 1
-                InitialPath = Replace(sPath, "[[INC]]", "-" & i.ToString)
+                sCandidatePath = Replace(sPath, "[[INC]]", "-" & i.ToString)
             End While
 
 
-            Return InitialPath
+            Return sCandidatePath
 
 
         Catch ex As Exception
@@ -690,9 +690,9 @@ Public Module M_FILEIO
     ''' <summary>
     ''' With no delimiter present, sParams gets one element holding the whole string.
     ''' </summary>
-    Public Sub SplitToArray(sParam As String, Dilem As String, ByRef sParams() As String)
-        If InStr(sParam, Dilem) Then
-            sParams = Split(sParam, Dilem)
+    Public Sub SplitToArray(sParam As String, sDelim As String, ByRef sParams() As String)
+        If InStr(sParam, sDelim) Then
+            sParams = Split(sParam, sDelim)
         Else
             ReDim sParams(0)
             sParams(0) = sParam
@@ -851,14 +851,14 @@ Public Module M_FILEIO
         If fileDir.Contains(":") Then
             Dim sb As New System.Text.StringBuilder(512)
             Dim size As Integer = sb.Capacity
-            Dim csvError As Integer = WNetGetConnection(instanceDirRoot, sb, size)
+            Dim iError As Integer = WNetGetConnection(instanceDirRoot, sb, size)
             ' Only this result lets the lookup pass. Any other result, success included, throws,
             ' and DeleteFile then returns False.
-            If csvError = &H8CA Then
+            If iError = &H8CA Then
                 'error: Not a shared or manual device
                 Return instanceDirRoot
             Else
-                Throw New ComponentModel.Win32Exception(csvError, "WNetGetConnection failed")
+                Throw New ComponentModel.Win32Exception(iError, "WNetGetConnection failed")
             End If
         Else
             Return instanceDirRoot
