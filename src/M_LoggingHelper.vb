@@ -32,11 +32,11 @@ Public Module M_LoggingHelper
 
         If FileExists(objLog.LogAssembly.Location, Nothing) Then
             ' File times are recorded only when the assembly file exists on disk.
-            Dim delAsmInfo As New System.IO.FileInfo(objLog.LogAssembly.Location)
+            Dim asmFileInfo As New System.IO.FileInfo(objLog.LogAssembly.Location)
 
-            objLog.Headers.Add("Application Last Access Time", delAsmInfo.LastAccessTime)
-            objLog.Headers.Add("Application Last Write Time", delAsmInfo.LastWriteTime)
-            objLog.Headers.Add("Application Creation Time", delAsmInfo.CreationTime)
+            objLog.Headers.Add("Application Last Access Time", asmFileInfo.LastAccessTime)
+            objLog.Headers.Add("Application Last Write Time", asmFileInfo.LastWriteTime)
+            objLog.Headers.Add("Application Creation Time", asmFileInfo.CreationTime)
         End If
 
         ' -- computer name --
@@ -650,17 +650,17 @@ Public Module M_LoggingHelper
     ''' Will NOT write to a log.
     ''' </summary>
     ''' <param name="exception"></param>
-    ''' <param name="userMessage"></param>
+    ''' <param name="forUserMessage"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function FormatExceptionMessage(ByVal exception As Exception, ByVal userMessage As Boolean) As String
+    Public Function FormatExceptionMessage(ByVal exception As Exception, ByVal forUserMessage As Boolean) As String
 
         Dim exceptionMessage As String = ""
 
         If (exception Is Nothing) Then
             exceptionMessage = "(Exception is NULL)"
         Else
-            If (userMessage) Then
+            If (forUserMessage) Then
                 ' Only a leading "System." is removed, ignoring case. For example,
                 ' "System.IO.IOException" shows as "IO.IOException", while types outside the
                 ' System namespace keep their full name.
@@ -674,7 +674,7 @@ Public Module M_LoggingHelper
             If (exception.InnerException IsNot Nothing) Then
                 ' Each inner exception is added after a blank line with an "[INNER]" prefix,
                 ' recursively, so the whole chain appears in order from outermost to innermost.
-                exceptionMessage &= String.Format("{0}{0}[INNER] {1}", vbNewLine, FormatExceptionMessage(exception.InnerException, userMessage))
+                exceptionMessage &= String.Format("{0}{0}[INNER] {1}", vbNewLine, FormatExceptionMessage(exception.InnerException, forUserMessage))
             End If
         End If
 
@@ -720,11 +720,11 @@ Public Module M_LoggingHelper
             ' Takes the digits that follow "DEBUG::" at the start of any line, ignoring case, and
             ' uses the first match only. For example, "debug::1" gives 1, which maps to 999. A
             ' minus sign is not matched, so negative values are never read from the launch file.
-            Dim regexp As Match = Regex.Match(fileContents, "(?<=^DEBUG::)\d+", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+            Dim debugMatch As Match = Regex.Match(fileContents, "(?<=^DEBUG::)\d+", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
 
-            If (regexp.Success) Then
-                If (Integer.TryParse(regexp.Value, intRelaunchVal)) Then
+            If (debugMatch.Success) Then
+                If (Integer.TryParse(debugMatch.Value, intRelaunchVal)) Then
                     debugVal = GetDebugLevelFromLaunchFile(intRelaunchVal)
                 End If
             End If
@@ -900,19 +900,19 @@ Public Module M_MessageBoxHelper
 
         ' -- Execute Display Message as an Asynchronous Action --
         ' -- Create delegate for the dsiplay message action
-        Dim dM As New ShowMessageBoxDelegate(AddressOf ShowSyncMessageBox)
+        Dim displayMessageDelegate As New ShowMessageBoxDelegate(AddressOf ShowSyncMessageBox)
 
         ' Only one box is shown per handle. Passing the same variable ByRef on every call
         ' suppresses a new box until the previous one has closed. Leaving asyncResult at its
         ' default of Nothing shows a box on every call.
         If (asyncResult Is Nothing OrElse asyncResult.IsCompleted) Then
             ' -- Execute displayMessage asynchronously --
-            Dim ar As AsyncCallback = Sub(result As IAsyncResult) ProcessMessageBoxAsync(result, callback)
+            Dim completedCallback As AsyncCallback = Sub(result As IAsyncResult) ProcessMessageBoxAsync(result, callback)
             ' BeginInvoke runs ShowSyncMessageBox on a thread-pool thread, so the caller does not
             ' wait. The handle is written back through the ByRef argument for the next duplicate
             ' check.
             Threading.Interlocked.Increment(AsyncMessageBoxCount)
-            asyncResult = dM.BeginInvoke(message, caption, buttons, images, ar, Nothing)
+            asyncResult = displayMessageDelegate.BeginInvoke(message, caption, buttons, images, completedCallback, Nothing)
         End If
 
     End Sub
@@ -1006,13 +1006,13 @@ Public Module M_MessageBoxHelper
 
         ' -- Execute Display Message as an Asynchronous Action --
         ' -- Create delegate for the dsiplay message action
-        Dim dM As New ShowInputBoxDelegate(AddressOf ShowSyncInputBox)
+        Dim inputBoxDelegate As New ShowInputBoxDelegate(AddressOf ShowSyncInputBox)
 
         If (asyncResult Is Nothing OrElse asyncResult.IsCompleted) Then
             ' -- Execute displayMessage asynchronously --
-            Dim ar As AsyncCallback = Sub(result As IAsyncResult) ProcessInputBoxAsync(result, callback)
+            Dim completedCallback As AsyncCallback = Sub(result As IAsyncResult) ProcessInputBoxAsync(result, callback)
             Threading.Interlocked.Increment(AsyncInputBoxCount)
-            asyncResult = dM.BeginInvoke(prompt, title, defaultResponse, xPos, yPos, ar, Nothing)
+            asyncResult = inputBoxDelegate.BeginInvoke(prompt, title, defaultResponse, xPos, yPos, completedCallback, Nothing)
         End If
 
     End Sub
