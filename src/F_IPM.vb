@@ -254,7 +254,7 @@ Public Class F_IPM
         'MenuHWnd present.  Someone may have forgotten there application
         'So we will just error out.
 
-        SendMessage(CLng(CallerIPM), 12, CInt(0), sPackage)
+        SendMessage(CLng(CallerIPM), 12, 0, sPackage)
 
         Dim tIPMRet As String
         tIPMRet = GetIPMText() 'Retrieves Latest IPM Response
@@ -316,7 +316,7 @@ Public Class F_IPM
             'MenuHWnd present.  Someone may have forgotten there application
             'So we will just error out.
 
-            SendMessage(sMenuHWnd, 12, CInt(0), sPackage)
+            SendMessage(sMenuHWnd, 12, 0, sPackage)
 
             Dim tIPMRet As String
             tIPMRet = GetIPMText() 'Retrieves Latest IPM Response

@@ -206,7 +206,7 @@ Module M_BIR
         If IsNumeric(Environ("GSSRLIPM")) Then
             ' When GSSRLIPM holds a number, the launch file is handed over by message and no
             ' process is started here, so bSync has no effect on this path.
-            F_IPM.SendMessage(CLng(Environ("GSSRLIPM")), 12, CInt(0), "5000" & Chr(2) & Chr(2) & sFILENAME)
+            F_IPM.SendMessage(CLng(Environ("GSSRLIPM")), 12, 0, "5000" & Chr(2) & Chr(2) & sFILENAME)
         Else
             If bSync Then
                 LaunchAppSynchronous(sEXE, 0)

@@ -126,7 +126,7 @@ Module M_Intl
                     iMax += 1
                     uT(iMax).ID = CLng(sRet(0))
                     uT(iMax).LangCode = CLng(sRet(1))
-                    uT(iMax).Translation = Trim(CStr(sRet(2)))
+                    uT(iMax).Translation = Trim(sRet(2))
                 End If
             End If
         Next

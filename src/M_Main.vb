@@ -668,7 +668,7 @@ Module M_Main
                 Next
 
                 'pass the "LMODE:1" flag to let the app know it's been booted from temp, and directly use cmd line from above.
-                sCommand = "LMODE:1 " & CStr(sCommand)
+                sCommand = "LMODE:1 " & sCommand
                 DL($"Restarting from Temp: {sNewPath} {sCommand}", DebugLevelType.InfoImportant)
                 ' Set before Process.Start so the started copy inherits it. That copy falls back
                 ' to this variable when its command line does not name an existing file.
