@@ -211,7 +211,7 @@ Module M_BIR
             If bSync Then
                 LaunchAppSynchronous(sEXE, 0)
             Else
-                Dim returnValue As Long = Shell(sEXE, AppWinStyle.MinimizedFocus)
+                Shell(sEXE, AppWinStyle.MinimizedFocus)
             End If
         End If
         ' True means the launch file was written and handed on. It says nothing about whether the
@@ -284,10 +284,8 @@ errorheader:
         Return 1
     End Function
     Private Function GetLaunchFileName()
-        Dim FILENAME
         Randomize()
-        FILENAME = Path.Combine(GetDebugDir(), "GABBICALL_" & uApp.Terminal & uApp.User & "_" & Format(Now, "yyyyMMdd") & "_" & Format(Now, "HHmmss") & "_" & RandomNumber(3000, 10))
-        Return FILENAME
+        Return Path.Combine(GetDebugDir(), "GABBICALL_" & uApp.Terminal & uApp.User & "_" & Format(Now, "yyyyMMdd") & "_" & Format(Now, "HHmmss") & "_" & RandomNumber(3000, 10))
     End Function
 #End Region
 

@@ -252,8 +252,7 @@ Module M_Main
         uApp.Terminal = GetPE(sLaunchFile, "TERMINAL")
         uApp.PgrmDir = GetPE(sLaunchFile, "PROGRAMSDIR")
         uApp.FileDir = GetPE(sLaunchFile, "FILESDIR")
-        Dim sTMP As String = GetPE(sLaunchFile, "MENUIPM")
-        uApp.MenuIPM = sTMP
+        uApp.MenuIPM = GetPE(sLaunchFile, "MENUIPM")
         uApp.ETCDir = GetPE(sLaunchFile, "ETCDIR")
         uApp.User = GetPE(sLaunchFile, "USER")
         uApp.UserID = GetPE(sLaunchFile, "USERID")
@@ -433,8 +432,7 @@ Module M_Main
         ' Non-terminating notifications are ignored. The message is shown only when the process is
         ' about to end.
         If e.IsTerminating Then
-            Dim exit_exception = e.ExceptionObject
-            MsgBox("Error: " & exit_exception.ToString)
+            MsgBox("Error: " & e.ExceptionObject.ToString)
         End If
     End Sub
 
@@ -712,8 +710,7 @@ Module M_Main
                 ProgramTitle = AssemblyName
             End If
 
-            Dim iPID As Integer = Process.GetCurrentProcess.Id
-            uApp.PID = iPID
+            uApp.PID = Process.GetCurrentProcess.Id
 
             fIPM.SendIPMText(-1, CStr(-1), 20300, AssemblyName, {CStr(uApp.PID), AssemblyName, ProgramTitle}, 5000)
 

@@ -1228,7 +1228,6 @@ Public Module M_VBHelper
     Public Function IsMouseOver(ByRef ctrl As Control, Optional rect As Rectangle = Nothing) As Boolean
         If (ctrl.IsDisposed) Then Return False
 
-        Dim ptLoc As Point = Cursor.Position
         Dim ptLocAbs As Point = ctrl.PointToScreen(Nothing)
 
         ' An omitted rect equals Rectangle.Empty, so an explicit all-zero rectangle also means the

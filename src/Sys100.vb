@@ -223,7 +223,6 @@ dwProcessId As Integer) As IntPtr
         Dim sRet As String = Nothing
         Try
             COBOL_PARMS = COBOL_PARMS & "LFVER::1" & vbNewLine
-            Dim sTerminal As String = PadZerosL(uApp.Terminal, 3)
             COBOL_PARMS = COBOL_PARMS & "TERMINAL::" & uApp.Terminal & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "USER::" & uApp.User & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "COMPANYCODE::" & sCoCode & vbNewLine
@@ -234,7 +233,6 @@ dwProcessId As Integer) As IntPtr
             COBOL_PARMS = COBOL_PARMS & "LC1::" & Format(Val(uApp.LC1), "000") & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "LC2::" & Format(Val(uApp.LC2), "000") & vbNewLine
 
-            Dim sCallingEXE As String = Application.ExecutablePath
             ' Only the file name after the last backslash is sent.
             COBOL_PARMS = COBOL_PARMS & "CALLER::" & Split(Application.ExecutablePath, "\").Last & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "SWITCHES::" & vbNewLine
