@@ -164,7 +164,7 @@ Public Class F_IPM
     Private Shared Function GetLatestMIPMFile( _
                        Optional ByRef terminalNumber As Integer = -1 _
                    ) As String
-        DLIPM("Looking up latest in use MIPM File", 200)
+        DLIPM("Looking up latest in use MIPM File", DebugLevelType.InfoImportant)
 
         Dim mipmFiles As List(Of String)
         Dim latestCreateDate As DateTime = DateTime.MinValue
@@ -184,7 +184,7 @@ Public Class F_IPM
         Next
 
         terminalNumber = GetTerminalFromMIPM(mipmFileInUse)
-        DLIPM($"Latest in use MIPM File found: {mipmFileInUse}", 200)
+        DLIPM($"Latest in use MIPM File found: {mipmFileInUse}", DebugLevelType.InfoImportant)
         Return mipmFileInUse
     End Function
 
@@ -407,7 +407,7 @@ Public Class F_IPM
     End Sub
 
     Private Shared Sub DLIPM(ByVal description As String,
-                             Optional ByVal debugLevel As Integer = 200,
+                             Optional ByVal debugLevel As Integer = DebugLevelType.InfoImportant,
                              <System.Runtime.CompilerServices.CallerMemberName()>
                              Optional ByVal memberName As String = "")
         M_LoggingHelper.DL(description, debugLevel, "", memberName, NameOf(F_IPM), 849)

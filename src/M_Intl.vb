@@ -99,7 +99,7 @@ Module M_Intl
             If M_FILEIO.FileExists(sFile, Nothing) = False Then
                 sFile = System.IO.Path.Combine(M_FILEIO.GetDebugDir(), "gsxlate.out")
                 If M_FILEIO.FileExists(sFile, Nothing) = False Then
-                    objLog.CurrentLine.AddRange("Sub*!*Last Action*!*Error*!*Error Message", "LoadTranslations*!*Loading tanslation file*!*-5000*!*Error: Failed to load translation file", False, False, 200, "*!*")
+                    objLog.CurrentLine.AddRange("Sub*!*Last Action*!*Error*!*Error Message", "LoadTranslations*!*Loading tanslation file*!*-5000*!*Error: Failed to load translation file", False, False, DebugLevelType.InfoImportant, "*!*")
                     objLog.CurrentLine.Commit(-5000)
                     End
                 End If

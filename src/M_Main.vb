@@ -76,9 +76,9 @@ Module M_Main
         If uApp.Debug Then
             ' LoadAppData must run first because it sets uApp.Debug from the launch file's DEBUG
             ' value. This overrides the level chosen in SetupLogging.
-            objLog.DebugLevel = 200
+            objLog.DebugLevel = DebugLevelType.InfoImportant
         Else
-            objLog.DebugLevel = 300
+            objLog.DebugLevel = DebugLevelType.InfoNotImportant
         End If
 
         'Setup all required database connections

@@ -16,7 +16,7 @@ Public Module M_VBHelper
     Dim _entryAssemblyInfo As AssemblyInfo = Nothing
 
 #Region "Debug Methods"
-    Private Sub DLVBH(ByVal description As String, Optional ByVal debugLevel As Integer = 200, Optional ByVal memberName As String = "")
+    Private Sub DLVBH(ByVal description As String, Optional ByVal debugLevel As Integer = DebugLevelType.InfoImportant, Optional ByVal memberName As String = "")
         M_LoggingHelper.DL(description, debugLevel, "", memberName, "M_VBHelper", 46)
     End Sub
     Private Sub DLExceptionVBH(ByVal ex As System.Exception, Optional ByVal description As String = "", Optional ByVal memberName As String = "")
@@ -874,7 +874,7 @@ Public Module M_VBHelper
             Else
                 bInternalUse = False
             End If
-            DLVBH(String.Format("Internal Use = {0}.  Domain = {1}", bInternalUse, UCase(Environment.GetEnvironmentVariable("USERDOMAIN") & "")), 200, "InternalUse")
+            DLVBH(String.Format("Internal Use = {0}.  Domain = {1}", bInternalUse, UCase(Environment.GetEnvironmentVariable("USERDOMAIN") & "")), DebugLevelType.InfoImportant, "InternalUse")
         End If
 
         Return bInternalUse
