@@ -120,7 +120,7 @@ Public Class F_IPM
         Return MenuHWnd
     End Function
 
-    Private Shared bl As String
+    Private Shared sEnteredMenuHWnd As String
 
     Private Shared Function GetHwndFromMIPMFile() As String
         Dim mipmFile As String
@@ -143,15 +143,15 @@ Public Class F_IPM
             End If
         Else
             If M_FILEIO.InIDE Then
-                ' Asks once per process while running in the IDE. The typed value is cached in bl
+                ' Asks once per process while running in the IDE. The typed value is cached in sEnteredMenuHWnd
                 ' and parsed the same way as GSSMC.
-                If bl = "" Then
+                If sEnteredMenuHWnd = "" Then
                     'added the following code to get ipm info by running outside the environment
                     'this is important for testing.
-                    bl = InputBox("Enter Menu HWnd: ")
+                    sEnteredMenuHWnd = InputBox("Enter Menu HWnd: ")
                 End If
 
-                mipmSplit = M_VBHelper.Split(bl, "|")
+                mipmSplit = M_VBHelper.Split(sEnteredMenuHWnd, "|")
                 instanceInUse = Mid(mipmSplit(0), 2, Len(mipmSplit(0)))
             Else
                 MsgBox("An active instance of the Global Shop menu was not found.  You will need to log into Global Shop to perform this action.")
@@ -365,11 +365,11 @@ Public Class F_IPM
     End Sub
 
     Public Shared Function WaitForMenuLaunch(ByVal progName As String, Optional ByVal waitTimeMS As Integer = 180000, Optional ByRef terminalNumber As Integer = -1) As Long
-        Dim startWait As Integer = 0
+        Dim elapsedMS As Integer = 0
         ' Counts actual elapsed time per pass, because one pass can block for a full reply wait.
         ' Returns the handle from the first non-empty reply to IPM 11500, or -1 once time runs
         ' out.
-        While startWait < waitTimeMS
+        While elapsedMS < waitTimeMS
             Dim dStart As Date = Now
             If Not String.IsNullOrWhiteSpace(GetLatestMIPMFile(terminalNumber)) Then
                 Dim tempHandle As Long = -1L
@@ -379,7 +379,7 @@ Public Class F_IPM
             Else
                 Thread.Sleep(100)
             End If
-            startWait += (Now - dStart).TotalMilliseconds
+            elapsedMS += (Now - dStart).TotalMilliseconds
         End While
         Return -1L
     End Function

@@ -222,13 +222,13 @@ Module M_BIR
 
     Friend Function GetBIRunID() As Long
         Try
-            Dim logID As Long
+            Dim BIRunID As Long
             ' Takes one past the highest BIRUNID, and the inserted row claims it. Returns -1 if
             ' either query fails.
-            logID = CLng(daConC.ExecuteScalar("SELECT TOP 1 BIRunID FROM BIR_RUN ORDER BY BIRUNID DESC", 0) + 1)
-            Dim sSQL As String = String.Format("Insert into BIR_RUN (BIRUNID, COMPANY, JOB_STREAM_ID, INVOKED, TERMINAL) values ({0},'{1}',0,'{2}','{3}')", logID, uApp.DefaultCoCode, Now.ToString("yyyy-MM-dd HH:mm:ss.fff"), uApp.Terminal)
+            BIRunID = CLng(daConC.ExecuteScalar("SELECT TOP 1 BIRunID FROM BIR_RUN ORDER BY BIRUNID DESC", 0) + 1)
+            Dim sSQL As String = String.Format("Insert into BIR_RUN (BIRUNID, COMPANY, JOB_STREAM_ID, INVOKED, TERMINAL) values ({0},'{1}',0,'{2}','{3}')", BIRunID, uApp.DefaultCoCode, Now.ToString("yyyy-MM-dd HH:mm:ss.fff"), uApp.Terminal)
             daConC.ExecuteNonQuery(sSQL)
-            Return logID
+            Return BIRunID
         Catch ex As Exception
 
         End Try

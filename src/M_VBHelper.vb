@@ -511,13 +511,13 @@ Public Module M_VBHelper
     <Extension()>
     Public Function ToInteger(ByVal value As String) As Integer
         ' Failure and the text "-1" both return -1.
-        Dim success As Integer = -1
+        Dim iResult As Integer = -1
 
-        If (Not TryParseInteger(value, success)) Then
-            success = -1
+        If (Not TryParseInteger(value, iResult)) Then
+            iResult = -1
         End If
 
-        Return success
+        Return iResult
     End Function
 
 #End Region
@@ -539,8 +539,8 @@ Public Module M_VBHelper
             Dim iNum As Integer = 0
             ' Only 0 and 1 are accepted. Through CInt rounding, "0.6" gives True, "0.5" gives
             ' False, and "2" fails.
-            Dim isNumeric As Boolean = TryParseInteger(sValue.Trim(), iNum)
-            If (isNumeric) Then
+            Dim bIsInteger As Boolean = TryParseInteger(sValue.Trim(), iNum)
+            If (bIsInteger) Then
                 If (iNum = 0) Then
                     result = False
                 ElseIf (iNum = 1) Then
@@ -563,18 +563,18 @@ Public Module M_VBHelper
         Return TryParseBoolean(value, Nothing)
     End Function
     Public Function ToBoolean(ByVal value As String) As Boolean
-        Dim success As Boolean = False
-        If (Not TryParseBoolean(value, success)) Then
-            success = False
+        Dim bResult As Boolean = False
+        If (Not TryParseBoolean(value, bResult)) Then
+            bResult = False
         End If
-        Return success
+        Return bResult
     End Function
     Public Function ToBoolean(ByVal value As Integer) As Boolean
-        Dim success As Boolean = False
-        If (Not TryParseBoolean(value, success)) Then
-            success = False
+        Dim bResult As Boolean = False
+        If (Not TryParseBoolean(value, bResult)) Then
+            bResult = False
         End If
-        Return success
+        Return bResult
     End Function
 #End Region
 
@@ -738,9 +738,9 @@ Public Module M_VBHelper
                                      If (e Is Nothing OrElse e Is DBNull.Value) Then Return True
 
                                      Dim sValue As String = e.ToString()
-                                     Dim success As Boolean = False
+                                     Dim bValue As Boolean = False
 
-                                     If (Not Boolean.TryParse(sValue, success)) Then
+                                     If (Not Boolean.TryParse(sValue, bValue)) Then
                                          Return True
                                      End If
 

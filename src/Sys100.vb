@@ -169,14 +169,14 @@ dwProcessId As Integer) As IntPtr
         Dim pInputString As String = ""
         Dim bProceed As Boolean = True
 
-        Dim sPOMode = "V" 'we don't let WRUNUserAccess go below View
+        Dim sSwitchMode = "V" 'we don't let WRUNUserAccess go below View
         If accessLevel = F_Main.AccessLevel.None OrElse accessLevel = F_Main.AccessLevel.NotSet Then
             Return "NO_ACCESS"
         Else
             If accessLevel = F_Main.AccessLevel.Edit Then
-                sPOMode = "O"
+                sSwitchMode = "O"
             ElseIf accessLevel = F_Main.AccessLevel.View Then
-                sPOMode = "V"
+                sSwitchMode = "V"
             End If
 
             Dim InputFile As String = IO.Path.Combine(M_FILEIO.GetDebugDir, Format(Now, "yyyymmddhhmmss") & CLng(Rnd() * 999999) & ".in")
@@ -191,7 +191,7 @@ dwProcessId As Integer) As IntPtr
             "CALLING-PGM::BOMWOCompare.exe" & Environment.NewLine &
             "ORDER-NO::" & Job & Environment.NewLine &
             "ORDER-LINE::" & Line.ToString & Environment.NewLine &
-            "SWITCH::" & sPOMode & Environment.NewLine &
+            "SWITCH::" & sSwitchMode & Environment.NewLine &
             "WORK-ORDER::" & Integer.Parse(Job).ToString("000000") & Environment.NewLine &
             "WO-SUFFIX::" & Sfx.ToString("000")
 
