@@ -120,7 +120,7 @@ Public Class F_IPM
         Return MenuHWnd
     End Function
 
-    Private Shared bl As String
+    Private Shared sEnteredMenuHWnd As String
 
     Private Shared Function GetHwndFromMIPMFile() As String
         Dim mipmFile As String
@@ -143,15 +143,15 @@ Public Class F_IPM
             End If
         Else
             If M_FILEIO.InIDE Then
-                ' Asks once per process while running in the IDE. The typed value is cached in bl
+                ' Asks once per process while running in the IDE. The typed value is cached in sEnteredMenuHWnd
                 ' and parsed the same way as GSSMC.
-                If bl = "" Then
+                If sEnteredMenuHWnd = "" Then
                     'added the following code to get ipm info by running outside the environment
                     'this is important for testing.
-                    bl = InputBox("Enter Menu HWnd: ")
+                    sEnteredMenuHWnd = InputBox("Enter Menu HWnd: ")
                 End If
 
-                mipmSplit = M_VBHelper.Split(bl, "|")
+                mipmSplit = M_VBHelper.Split(sEnteredMenuHWnd, "|")
                 instanceInUse = Mid(mipmSplit(0), 2, Len(mipmSplit(0)))
             Else
                 MsgBox("An active instance of the Global Shop menu was not found.  You will need to log into Global Shop to perform this action.")
@@ -164,7 +164,7 @@ Public Class F_IPM
     Private Shared Function GetLatestMIPMFile( _
                        Optional ByRef terminalNumber As Integer = -1 _
                    ) As String
-        DLIPM("Looking up latest in use MIPM File", 200)
+        DLIPM("Looking up latest in use MIPM File", DebugLevelType.InfoImportant)
 
         Dim mipmFiles As List(Of String)
         Dim latestCreateDate As DateTime = DateTime.MinValue
@@ -184,7 +184,7 @@ Public Class F_IPM
         Next
 
         terminalNumber = GetTerminalFromMIPM(mipmFileInUse)
-        DLIPM($"Latest in use MIPM File found: {mipmFileInUse}", 200)
+        DLIPM($"Latest in use MIPM File found: {mipmFileInUse}", DebugLevelType.InfoImportant)
         Return mipmFileInUse
     End Function
 
@@ -254,7 +254,7 @@ Public Class F_IPM
         'MenuHWnd present.  Someone may have forgotten there application
         'So we will just error out.
 
-        SendMessage(CLng(CallerIPM), 12, CInt(0), sPackage)
+        SendMessage(CLng(CallerIPM), 12, 0, sPackage)
 
         Dim tIPMRet As String
         tIPMRet = GetIPMText() 'Retrieves Latest IPM Response
@@ -316,7 +316,7 @@ Public Class F_IPM
             'MenuHWnd present.  Someone may have forgotten there application
             'So we will just error out.
 
-            SendMessage(sMenuHWnd, 12, CInt(0), sPackage)
+            SendMessage(sMenuHWnd, 12, 0, sPackage)
 
             Dim tIPMRet As String
             tIPMRet = GetIPMText() 'Retrieves Latest IPM Response
@@ -365,11 +365,11 @@ Public Class F_IPM
     End Sub
 
     Public Shared Function WaitForMenuLaunch(ByVal progName As String, Optional ByVal waitTimeMS As Integer = 180000, Optional ByRef terminalNumber As Integer = -1) As Long
-        Dim startWait As Integer = 0
+        Dim elapsedMS As Integer = 0
         ' Counts actual elapsed time per pass, because one pass can block for a full reply wait.
         ' Returns the handle from the first non-empty reply to IPM 11500, or -1 once time runs
         ' out.
-        While startWait < waitTimeMS
+        While elapsedMS < waitTimeMS
             Dim dStart As Date = Now
             If Not String.IsNullOrWhiteSpace(GetLatestMIPMFile(terminalNumber)) Then
                 Dim tempHandle As Long = -1L
@@ -379,7 +379,7 @@ Public Class F_IPM
             Else
                 Thread.Sleep(100)
             End If
-            startWait += (Now - dStart).TotalMilliseconds
+            elapsedMS += (Now - dStart).TotalMilliseconds
         End While
         Return -1L
     End Function
@@ -407,7 +407,7 @@ Public Class F_IPM
     End Sub
 
     Private Shared Sub DLIPM(ByVal description As String,
-                             Optional ByVal debugLevel As Integer = 200,
+                             Optional ByVal debugLevel As Integer = DebugLevelType.InfoImportant,
                              <System.Runtime.CompilerServices.CallerMemberName()>
                              Optional ByVal memberName As String = "")
         M_LoggingHelper.DL(description, debugLevel, "", memberName, NameOf(F_IPM), 849)

@@ -206,12 +206,12 @@ Module M_BIR
         If IsNumeric(Environ("GSSRLIPM")) Then
             ' When GSSRLIPM holds a number, the launch file is handed over by message and no
             ' process is started here, so bSync has no effect on this path.
-            F_IPM.SendMessage(CLng(Environ("GSSRLIPM")), 12, CInt(0), "5000" & Chr(2) & Chr(2) & sFILENAME)
+            F_IPM.SendMessage(CLng(Environ("GSSRLIPM")), 12, 0, "5000" & Chr(2) & Chr(2) & sFILENAME)
         Else
             If bSync Then
                 LaunchAppSynchronous(sEXE, 0)
             Else
-                Dim returnValue As Long = Shell(sEXE, AppWinStyle.MinimizedFocus)
+                Shell(sEXE, AppWinStyle.MinimizedFocus)
             End If
         End If
         ' True means the launch file was written and handed on. It says nothing about whether the
@@ -222,13 +222,13 @@ Module M_BIR
 
     Friend Function GetBIRunID() As Long
         Try
-            Dim logID As Long
+            Dim BIRunID As Long
             ' Takes one past the highest BIRUNID, and the inserted row claims it. Returns -1 if
             ' either query fails.
-            logID = CLng(daConC.ExecuteScalar("SELECT TOP 1 BIRunID FROM BIR_RUN ORDER BY BIRUNID DESC", 0) + 1)
-            Dim sSQL As String = String.Format("Insert into BIR_RUN (BIRUNID, COMPANY, JOB_STREAM_ID, INVOKED, TERMINAL) values ({0},'{1}',0,'{2}','{3}')", logID, uApp.DefaultCoCode, Now.ToString("yyyy-MM-dd HH:mm:ss.fff"), uApp.Terminal)
+            BIRunID = CLng(daConC.ExecuteScalar("SELECT TOP 1 BIRunID FROM BIR_RUN ORDER BY BIRUNID DESC", 0) + 1)
+            Dim sSQL As String = String.Format("Insert into BIR_RUN (BIRUNID, COMPANY, JOB_STREAM_ID, INVOKED, TERMINAL) values ({0},'{1}',0,'{2}','{3}')", BIRunID, uApp.DefaultCoCode, Now.ToString("yyyy-MM-dd HH:mm:ss.fff"), uApp.Terminal)
             daConC.ExecuteNonQuery(sSQL)
-            Return logID
+            Return BIRunID
         Catch ex As Exception
 
         End Try
@@ -284,10 +284,8 @@ errorheader:
         Return 1
     End Function
     Private Function GetLaunchFileName()
-        Dim FILENAME
         Randomize()
-        FILENAME = Path.Combine(GetDebugDir(), "GABBICALL_" & uApp.Terminal & uApp.User & "_" & Format(Now, "yyyyMMdd") & "_" & Format(Now, "HHmmss") & "_" & RandomNumber(3000, 10))
-        Return FILENAME
+        Return Path.Combine(GetDebugDir(), "GABBICALL_" & uApp.Terminal & uApp.User & "_" & Format(Now, "yyyyMMdd") & "_" & Format(Now, "HHmmss") & "_" & RandomNumber(3000, 10))
     End Function
 #End Region
 

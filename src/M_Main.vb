@@ -76,9 +76,9 @@ Module M_Main
         If uApp.Debug Then
             ' LoadAppData must run first because it sets uApp.Debug from the launch file's DEBUG
             ' value. This overrides the level chosen in SetupLogging.
-            objLog.DebugLevel = 200
+            objLog.DebugLevel = DebugLevelType.InfoImportant
         Else
-            objLog.DebugLevel = 300
+            objLog.DebugLevel = DebugLevelType.InfoNotImportant
         End If
 
         'Setup all required database connections
@@ -190,7 +190,6 @@ Module M_Main
 #Region "Set up application"
 
 
-    '9/2/16 PORTING (Can probably use this code directly in future projects)
     ''' <summary>
     ''' Determine debug location and level, setup logging
     ''' </summary>
@@ -252,8 +251,7 @@ Module M_Main
         uApp.Terminal = GetPE(sLaunchFile, "TERMINAL")
         uApp.PgrmDir = GetPE(sLaunchFile, "PROGRAMSDIR")
         uApp.FileDir = GetPE(sLaunchFile, "FILESDIR")
-        Dim sTMP As String = GetPE(sLaunchFile, "MENUIPM")
-        uApp.MenuIPM = sTMP
+        uApp.MenuIPM = GetPE(sLaunchFile, "MENUIPM")
         uApp.ETCDir = GetPE(sLaunchFile, "ETCDIR")
         uApp.User = GetPE(sLaunchFile, "USER")
         uApp.UserID = GetPE(sLaunchFile, "USERID")
@@ -433,8 +431,7 @@ Module M_Main
         ' Non-terminating notifications are ignored. The message is shown only when the process is
         ' about to end.
         If e.IsTerminating Then
-            Dim exit_exception = e.ExceptionObject
-            MsgBox("Error: " & exit_exception.ToString)
+            MsgBox("Error: " & e.ExceptionObject.ToString)
         End If
     End Sub
 
@@ -442,7 +439,6 @@ Module M_Main
 
 #Region "Global functions"
 
-    '9/13/16 PORTED [gss_common - gssStringAndPath]
     ''' <summary>
     ''' Removes all characters except letters, digits, underscores and periods
     ''' </summary>
@@ -668,7 +664,7 @@ Module M_Main
                 Next
 
                 'pass the "LMODE:1" flag to let the app know it's been booted from temp, and directly use cmd line from above.
-                sCommand = "LMODE:1 " & CStr(sCommand)
+                sCommand = "LMODE:1 " & sCommand
                 DL($"Restarting from Temp: {sNewPath} {sCommand}", DebugLevelType.InfoImportant)
                 ' Set before Process.Start so the started copy inherits it. That copy falls back
                 ' to this variable when its command line does not name an existing file.
@@ -712,8 +708,7 @@ Module M_Main
                 ProgramTitle = AssemblyName
             End If
 
-            Dim iPID As Integer = Process.GetCurrentProcess.Id
-            uApp.PID = iPID
+            uApp.PID = Process.GetCurrentProcess.Id
 
             fIPM.SendIPMText(-1, CStr(-1), 20300, AssemblyName, {CStr(uApp.PID), AssemblyName, ProgramTitle}, 5000)
 

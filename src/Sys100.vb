@@ -169,14 +169,14 @@ dwProcessId As Integer) As IntPtr
         Dim pInputString As String = ""
         Dim bProceed As Boolean = True
 
-        Dim sPOMode = "V" 'we don't let WRUNUserAccess go below View
+        Dim sSwitchMode = "V" 'we don't let WRUNUserAccess go below View
         If accessLevel = F_Main.AccessLevel.None OrElse accessLevel = F_Main.AccessLevel.NotSet Then
             Return "NO_ACCESS"
         Else
             If accessLevel = F_Main.AccessLevel.Edit Then
-                sPOMode = "O"
+                sSwitchMode = "O"
             ElseIf accessLevel = F_Main.AccessLevel.View Then
-                sPOMode = "V"
+                sSwitchMode = "V"
             End If
 
             Dim InputFile As String = IO.Path.Combine(M_FILEIO.GetDebugDir, Format(Now, "yyyymmddhhmmss") & CLng(Rnd() * 999999) & ".in")
@@ -191,7 +191,7 @@ dwProcessId As Integer) As IntPtr
             "CALLING-PGM::BOMWOCompare.exe" & Environment.NewLine &
             "ORDER-NO::" & Job & Environment.NewLine &
             "ORDER-LINE::" & Line.ToString & Environment.NewLine &
-            "SWITCH::" & sPOMode & Environment.NewLine &
+            "SWITCH::" & sSwitchMode & Environment.NewLine &
             "WORK-ORDER::" & Integer.Parse(Job).ToString("000000") & Environment.NewLine &
             "WO-SUFFIX::" & Sfx.ToString("000")
 
@@ -223,7 +223,6 @@ dwProcessId As Integer) As IntPtr
         Dim sRet As String = Nothing
         Try
             COBOL_PARMS = COBOL_PARMS & "LFVER::1" & vbNewLine
-            Dim sTerminal As String = PadZerosL(uApp.Terminal, 3)
             COBOL_PARMS = COBOL_PARMS & "TERMINAL::" & uApp.Terminal & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "USER::" & uApp.User & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "COMPANYCODE::" & sCoCode & vbNewLine
@@ -234,7 +233,6 @@ dwProcessId As Integer) As IntPtr
             COBOL_PARMS = COBOL_PARMS & "LC1::" & Format(Val(uApp.LC1), "000") & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "LC2::" & Format(Val(uApp.LC2), "000") & vbNewLine
 
-            Dim sCallingEXE As String = Application.ExecutablePath
             ' Only the file name after the last backslash is sent.
             COBOL_PARMS = COBOL_PARMS & "CALLER::" & Split(Application.ExecutablePath, "\").Last & vbNewLine
             COBOL_PARMS = COBOL_PARMS & "SWITCHES::" & vbNewLine
