@@ -190,6 +190,7 @@ Module M_Main
 #Region "Set up application"
 
 
+    '9/2/16 PORTING (Can probably use this code directly in future projects)
     ''' <summary>
     ''' Determine debug location and level, setup logging
     ''' </summary>
@@ -439,6 +440,7 @@ Module M_Main
 
 #Region "Global functions"
 
+    '9/13/16 PORTED [gss_common - gssStringAndPath]
     ''' <summary>
     ''' Removes all characters except letters, digits, underscores and periods
     ''' </summary>
