@@ -354,10 +354,10 @@ Public Class F_IPM
 
     End Function
 
-    Private Sub SplitToArray(ByVal sParam As String, ByVal Dilem As String, ByRef sParams() As String)
+    Private Sub SplitToArray(ByVal sParam As String, ByVal sDelim As String, ByRef sParams() As String)
         'Actual Call
-        If InStr(sParam, Dilem) <> 0 Then
-            sParams = M_VBHelper.Split(sParam, Dilem)
+        If InStr(sParam, sDelim) <> 0 Then
+            sParams = M_VBHelper.Split(sParam, sDelim)
         Else
             ReDim sParams(0)
             sParams(0) = sParam
