@@ -90,7 +90,7 @@ Public Module M_LoggingHelper
     Public Sub SetupLog(ByRef objLog As Log, _
                         ByVal logName As String, ByVal localLogging As Boolean, _
                         ByVal debugLevel As Integer, _
-                        Optional ByVal programType As Integer = 5000, _
+                        Optional ByVal programType As Integer = LogID.VbNet, _
                          Optional ByVal maxFileSize As Integer = -1, _
                          Optional ByVal primaryAssembly As System.Reflection.Assembly = Nothing, _
                          Optional ByVal launchFilePath As String = "", _

@@ -213,7 +213,7 @@ Module M_Main
         DebugLevel = GetDebugLevel(DebugLevelFromLF, DebugLevelFilePath)
 
         'Set up logging
-        SetupLog(objLog, sDebugFile, True, DebugLevel, 5000, -1, Nothing, GetLaunchFilePath, False, Nothing)
+        SetupLog(objLog, sDebugFile, True, DebugLevel, LogID.VbNet, -1, Nothing, GetLaunchFilePath, False, Nothing)
 
     End Sub
 
