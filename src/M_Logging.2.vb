@@ -573,7 +573,7 @@ Partial Public Module M_Logging
                 TrySetKeyValue(item.Key, item.Value)
             End If
         End Sub
-        Protected Sub Add1(ByVal key As LogLineParameter, ByVal value As Object) Implements IDictionary(Of LogLineParameter, Object).Add
+        Protected Sub AddKeyValue(ByVal key As LogLineParameter, ByVal value As Object) Implements IDictionary(Of LogLineParameter, Object).Add
             'Adds an element with the provided key and value to the System.Collections.Generic.IDictionary(Of TKey,TValue).
             If Not IsCommitted() Then
                 ' As with the KeyValuePair overload, IDictionary.Add acts as a set on a key Init
@@ -657,7 +657,7 @@ Partial Public Module M_Logging
         ''' </summary>
         Protected Function Remove(ByVal item As KeyValuePair(Of LogLineParameter, Object)) As Boolean Implements ICollection(Of KeyValuePair(Of LogLineParameter, Object)).Remove
             'Removes the first occurrence of a specific object from the System.Collections.Generic.ICollection(Of T).
-            Return Me.Remove1(item.Key)
+            Return Me.RemoveKeyValue(item.Key)
         End Function
 
         Protected Function ClearParameter(ByVal parameter As Object) As Boolean
@@ -859,7 +859,7 @@ Partial Public Module M_Logging
                 Return Me.items.Keys
             End Get
         End Property
-        Protected Function Remove1(ByVal key As LogLineParameter) As Boolean Implements IDictionary(Of LogLineParameter, Object).Remove
+        Protected Function RemoveKeyValue(ByVal key As LogLineParameter) As Boolean Implements IDictionary(Of LogLineParameter, Object).Remove
             'Removes the value of the given key.
             If Not Me.IsCommitted AndAlso Me.items.ContainsKey(key) Then
                 Return TrySetKeyValue(key, Nothing)
@@ -886,7 +886,7 @@ Partial Public Module M_Logging
             'Returns an enumerator that iterates through the collection.
             Return items.GetEnumerator
         End Function
-        Protected Friend Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+        Protected Friend Function GetNonGenericEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             'Returns an enumerator that iterates through the collection.
             Return items.GetEnumerator
         End Function

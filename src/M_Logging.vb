@@ -1111,7 +1111,7 @@ Public Module M_Logging
             Return DirectCast(Me.items.GetEnumerator(), IEnumerator(Of LogHeader))
         End Function
 
-        Protected Friend Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
+        Protected Friend Function GetNonGenericEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
             Return DirectCast(Me.items.GetEnumerator(), System.Collections.IEnumerator)
         End Function
 
@@ -1543,7 +1543,7 @@ Public Module M_Logging
             Return DirectCast(Me.items.GetEnumerator(), IEnumerator(Of LogLineParameter))
         End Function
 
-        Protected Friend Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
+        Protected Friend Function GetNonGenericEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
             Return DirectCast(Me.items.GetEnumerator(), System.Collections.IEnumerator)
         End Function
 
