@@ -556,13 +556,13 @@ Partial Public Module M_Logging
         Public Overrides Function ToString() As String
             ' 30\\\{MM/dd/yyyy hh:mm:ss}\\\{DebugLevel}\\\{item}{&}{item}{&}...
 
-            Dim items() As String = (From kvp In Me.items
+            Dim valueTexts() As String = (From kvp In Me.items
                                      Select If(kvp.Value Is Nothing,
                                             "||", kvp.Value.ToString)).ToArray
             ' Fields are separated by \\\ and values by {&}, in header order, with a Nothing value
             ' written as ||. "General Date" follows the current culture, so the date text is not
             ' fixed to the pattern in the summary.
-            Return String.Format("30\\\{0}\\\{1}\\\{2}", Format(Me.DateCommitted, "General Date"), Me.DebugLevel, Strings.Join(items, "{&}"))
+            Return String.Format("30\\\{0}\\\{1}\\\{2}", Format(Me.DateCommitted, "General Date"), Me.DebugLevel, Strings.Join(valueTexts, "{&}"))
         End Function
         Protected Sub Add(ByVal item As KeyValuePair(Of LogLineParameter, Object)) Implements ICollection(Of KeyValuePair(Of LogLineParameter, Object)).Add
             'Adds an item to the System.Collections.Generic.ICollection(Of T).

@@ -412,12 +412,12 @@ Public Module M_Logging
             ' Only an existing, non-empty launch file is read. A key missing from it sets its
             ' property to "", replacing the environment value set by Clear.
             If Me.LaunchFilePath <> "" AndAlso IO.File.Exists(Me.LaunchFilePath) Then
-                Dim text As String = M_Logging.FileToString(Me.LaunchFilePath)
-                If text <> "" Then
-                    Me.NetworkDirectory = M_Logging.GetLaunchFileVal(text, "FILESDIR")
-                    Me.CompanyCode = M_Logging.GetLaunchFileVal(text, "COMPANYCODE")
-                    Me.GSUser = M_Logging.GetLaunchFileVal(text, "USER")
-                    Me.GSTerminal = M_Logging.GetLaunchFileVal(text, "TERMINAL")
+                Dim launchFileText As String = M_Logging.FileToString(Me.LaunchFilePath)
+                If launchFileText <> "" Then
+                    Me.NetworkDirectory = M_Logging.GetLaunchFileVal(launchFileText, "FILESDIR")
+                    Me.CompanyCode = M_Logging.GetLaunchFileVal(launchFileText, "COMPANYCODE")
+                    Me.GSUser = M_Logging.GetLaunchFileVal(launchFileText, "USER")
+                    Me.GSTerminal = M_Logging.GetLaunchFileVal(launchFileText, "TERMINAL")
                 End If
             End If
         End Sub
@@ -1340,22 +1340,22 @@ Public Module M_Logging
         End Sub
         Public Sub AddRange(ByVal logLineParameters As Object(,), Optional ByVal clear As Boolean = False, Optional ByVal commit As Boolean = False)
             Try
-                Dim logHeadersList As New List(Of Object())
+                Dim logLineParametersList As New List(Of Object())
                 Dim arraySize As Integer = -1
                 ' Each row holds the name, the data type (a name or a number, normalized as in the
                 ' string overload) and the grouped flag.
-                If Not M_Logging.Convert2DArrayToList(logLineParameters, logHeadersList, arraySize) OrElse arraySize <> 3 Then
+                If Not M_Logging.Convert2DArrayToList(logLineParameters, logLineParametersList, arraySize) OrElse arraySize <> 3 Then
                     Throw New ArgumentException("Unable to add LogLineParameters.  Each value must be an array with three positions.", "logLineParameters")
                 End If
-                Dim dataTypeNames As String() = (From dtn As Object() In logHeadersList Select If(IsNumeric(dtn(1)), dtn(1).ToString, Replace(dtn(1).ToString.Trim.ToUpper, "VALUE", "") & "VALUE")).ToArray
-                Dim grouping As Object() = (From grp As Object() In logHeadersList Select grp(2)).ToArray()
+                Dim dataTypeNames As String() = (From dtn As Object() In logLineParametersList Select If(IsNumeric(dtn(1)), dtn(1).ToString, Replace(dtn(1).ToString.Trim.ToUpper, "VALUE", "") & "VALUE")).ToArray
+                Dim grouping As Object() = (From grp As Object() In logLineParametersList Select grp(2)).ToArray()
                 If (dataTypeNames.ToList).Exists(Function(i) Not M_Logging.TryParseEnum(i.ToString, True, LogDataType.StringValue)) Then
                     Throw New ArgumentException("Invalid data type values given.", "types")
                 End If
                 If (grouping.ToList).Exists(Function(i) Not Boolean.TryParse(i.ToString, False)) Then
                     Throw New ArgumentException("Invalid boolean grouped value given.", "grouped")
                 End If
-                Dim logLineParametersRay() As LogLineParameter = (From llpl As Object() In logHeadersList Select New LogLineParameter(llpl(0).ToString(), CType([Enum].Parse(GetType(LogDataType), If(IsNumeric(llpl(1)), llpl(1).ToString, Replace(llpl(1).ToString.Trim.ToUpper, "VALUE", "") & "VALUE"), True), LogDataType), Boolean.Parse(llpl(2).ToString))).ToArray
+                Dim logLineParametersRay() As LogLineParameter = (From llpl As Object() In logLineParametersList Select New LogLineParameter(llpl(0).ToString(), CType([Enum].Parse(GetType(LogDataType), If(IsNumeric(llpl(1)), llpl(1).ToString, Replace(llpl(1).ToString.Trim.ToUpper, "VALUE", "") & "VALUE"), True), LogDataType), Boolean.Parse(llpl(2).ToString))).ToArray
                 Me.AddRange(logLineParametersRay, clear, commit)
             Catch ex As ArgumentException
                 M_Logging.RaiseLoggingError(exception:=ex)
@@ -1668,10 +1668,10 @@ Public Module M_Logging
     Private Function InternalUse() As Boolean
         Static bInternal As Boolean
 
-        Static bRet As Boolean = False
+        Static bInternalChecked As Boolean = False
 
-        If Not bRet Then
-            bRet = True
+        If Not bInternalChecked Then
+            bInternalChecked = True
             If UCase(Environment.GetEnvironmentVariable("USERDOMAIN") & "") = "PELNETEC" Then
                 bInternal = True
             ElseIf UCase(Environment.GetEnvironmentVariable("USERDOMAIN") & "") = "PELDERIX" Then
