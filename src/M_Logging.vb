@@ -1525,8 +1525,7 @@ Public Module M_Logging
         End Sub
         Public Property Item(ByVal index As Integer) As LogLineParameter Implements IList(Of LogLineParameter).Item
             Get
-                Dim items2 As IList(Of LogLineParameter) = Me.items.AsReadOnly()
-                Return items2(index)
+                Return Me.items.AsReadOnly()(index)
             End Get
             Set(value As LogLineParameter)
                 If Not Me.IsCommittedException() Then
