@@ -25,7 +25,7 @@ Partial Public Module M_Logging
         ''' This default of 200 matches the default in AddRange and the value Clear restores. It
         ''' only records the line's level; Commit filters on its own argument, not on this property.
         ''' </summary>
-        Public Property DebugLevel As Integer = 200
+        Public Property DebugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant
 
         Public Property DateCommitted As Date
             Get
@@ -123,7 +123,7 @@ Partial Public Module M_Logging
         Public Function AddRange(ByVal values As String,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200,
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant,
                               Optional ByVal delimitter As String = "*!*") As Boolean
             'This property allows you to add any number of parameter values split 
             'with a single specified delimitter.  The values are mappped to the 
@@ -170,7 +170,7 @@ Partial Public Module M_Logging
                               ByVal values As String,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200,
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant,
                               Optional ByVal delimitter As String = "*!*") As Boolean
             'This property allows you to add any number of parameter values split 
             'with a single specified delimitter.  The values are mappped to the 
@@ -203,7 +203,7 @@ Partial Public Module M_Logging
         Public Function AddRange(ByVal values() As Object,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
             'This property accepts an array of values representing values to assign
             'to the items in the logline according to their index position.
 
@@ -254,7 +254,7 @@ Partial Public Module M_Logging
                               ByVal values() As Object,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
             'This property accepts an array of values representing values to assign
             'to the items in the logline according to their index position.
 
@@ -296,7 +296,7 @@ Partial Public Module M_Logging
         Public Function AddRange(ByVal logLineValues(,) As Object,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
             'Adds a range of values to the line as defined by a two 
             'dimensional collection of values where the inner bounds of the 
             'array must be of length = 2 (a parameter and a value).
@@ -329,7 +329,7 @@ Partial Public Module M_Logging
         Protected Function AddRange(ByVal logLineValues() As DictionaryEntry,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
 
             Dim success As Boolean = False
 
@@ -612,7 +612,7 @@ Partial Public Module M_Logging
             If Not Me.IsCommitted Then
 
                 'Reset debug level to default value.
-                Me.DebugLevel = 200
+                Me.DebugLevel = M_LoggingHelper.DebugLevelType.InfoImportant
 
                 ' The keys are copied first, because writing a value while enumerating Keys would
                 ' invalidate the enumerator.

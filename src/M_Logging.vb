@@ -668,7 +668,7 @@ Public Module M_Logging
         Protected Sub PrintCurrentLine()
             If Me.CurrentLine.Status = LoggingElementStatus.Print Then
                 ' Levels below 100 count as error lines.
-                If Me.CurrentLine.DebugLevel < 100 Then
+                If Me.CurrentLine.DebugLevel < M_LoggingHelper.DebugLevelType.ErrorWarning Then
                     Me.ErrorLinesPresent = True
                 End If
                 ' The lowest level written is kept for the StopLogging(Integer) overload to
