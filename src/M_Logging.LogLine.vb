@@ -25,7 +25,7 @@ Partial Public Module M_Logging
         ''' This default of 200 matches the default in AddRange and the value Clear restores. It
         ''' only records the line's level; Commit filters on its own argument, not on this property.
         ''' </summary>
-        Public Property DebugLevel As Integer = 200
+        Public Property DebugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant
 
         Public Property DateCommitted As Date
             Get
@@ -123,7 +123,7 @@ Partial Public Module M_Logging
         Public Function AddRange(ByVal values As String,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200,
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant,
                               Optional ByVal delimitter As String = "*!*") As Boolean
             'This property allows you to add any number of parameter values split 
             'with a single specified delimitter.  The values are mappped to the 
@@ -170,7 +170,7 @@ Partial Public Module M_Logging
                               ByVal values As String,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200,
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant,
                               Optional ByVal delimitter As String = "*!*") As Boolean
             'This property allows you to add any number of parameter values split 
             'with a single specified delimitter.  The values are mappped to the 
@@ -203,7 +203,7 @@ Partial Public Module M_Logging
         Public Function AddRange(ByVal values() As Object,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
             'This property accepts an array of values representing values to assign
             'to the items in the logline according to their index position.
 
@@ -254,7 +254,7 @@ Partial Public Module M_Logging
                               ByVal values() As Object,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
             'This property accepts an array of values representing values to assign
             'to the items in the logline according to their index position.
 
@@ -296,7 +296,7 @@ Partial Public Module M_Logging
         Public Function AddRange(ByVal logLineValues(,) As Object,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
             'Adds a range of values to the line as defined by a two 
             'dimensional collection of values where the inner bounds of the 
             'array must be of length = 2 (a parameter and a value).
@@ -329,7 +329,7 @@ Partial Public Module M_Logging
         Protected Function AddRange(ByVal logLineValues() As DictionaryEntry,
                               Optional ByVal clear As Boolean = False,
                               Optional ByVal commit As Boolean = False,
-                              Optional ByVal debugLevel As Integer = 200) As Boolean
+                              Optional ByVal debugLevel As Integer = M_LoggingHelper.DebugLevelType.InfoImportant) As Boolean
 
             Dim success As Boolean = False
 
@@ -556,13 +556,13 @@ Partial Public Module M_Logging
         Public Overrides Function ToString() As String
             ' 30\\\{MM/dd/yyyy hh:mm:ss}\\\{DebugLevel}\\\{item}{&}{item}{&}...
 
-            Dim items() As String = (From kvp In Me.items
+            Dim valueTexts() As String = (From kvp In Me.items
                                      Select If(kvp.Value Is Nothing,
                                             "||", kvp.Value.ToString)).ToArray
             ' Fields are separated by \\\ and values by {&}, in header order, with a Nothing value
             ' written as ||. "General Date" follows the current culture, so the date text is not
             ' fixed to the pattern in the summary.
-            Return String.Format("30\\\{0}\\\{1}\\\{2}", Format(Me.DateCommitted, "General Date"), Me.DebugLevel, Strings.Join(items, "{&}"))
+            Return String.Format("30\\\{0}\\\{1}\\\{2}", Format(Me.DateCommitted, "General Date"), Me.DebugLevel, Strings.Join(valueTexts, "{&}"))
         End Function
         Protected Sub Add(ByVal item As KeyValuePair(Of LogLineParameter, Object)) Implements ICollection(Of KeyValuePair(Of LogLineParameter, Object)).Add
             'Adds an item to the System.Collections.Generic.ICollection(Of T).
@@ -573,7 +573,7 @@ Partial Public Module M_Logging
                 TrySetKeyValue(item.Key, item.Value)
             End If
         End Sub
-        Protected Sub Add1(ByVal key As LogLineParameter, ByVal value As Object) Implements IDictionary(Of LogLineParameter, Object).Add
+        Protected Sub AddKeyValue(ByVal key As LogLineParameter, ByVal value As Object) Implements IDictionary(Of LogLineParameter, Object).Add
             'Adds an element with the provided key and value to the System.Collections.Generic.IDictionary(Of TKey,TValue).
             If Not IsCommitted() Then
                 ' As with the KeyValuePair overload, IDictionary.Add acts as a set on a key Init
@@ -612,7 +612,7 @@ Partial Public Module M_Logging
             If Not Me.IsCommitted Then
 
                 'Reset debug level to default value.
-                Me.DebugLevel = 200
+                Me.DebugLevel = M_LoggingHelper.DebugLevelType.InfoImportant
 
                 ' The keys are copied first, because writing a value while enumerating Keys would
                 ' invalidate the enumerator.
@@ -657,7 +657,7 @@ Partial Public Module M_Logging
         ''' </summary>
         Protected Function Remove(ByVal item As KeyValuePair(Of LogLineParameter, Object)) As Boolean Implements ICollection(Of KeyValuePair(Of LogLineParameter, Object)).Remove
             'Removes the first occurrence of a specific object from the System.Collections.Generic.ICollection(Of T).
-            Return Me.Remove1(item.Key)
+            Return Me.RemoveKeyValue(item.Key)
         End Function
 
         Protected Function ClearParameter(ByVal parameter As Object) As Boolean
@@ -859,7 +859,7 @@ Partial Public Module M_Logging
                 Return Me.items.Keys
             End Get
         End Property
-        Protected Function Remove1(ByVal key As LogLineParameter) As Boolean Implements IDictionary(Of LogLineParameter, Object).Remove
+        Protected Function RemoveKeyValue(ByVal key As LogLineParameter) As Boolean Implements IDictionary(Of LogLineParameter, Object).Remove
             'Removes the value of the given key.
             If Not Me.IsCommitted AndAlso Me.items.ContainsKey(key) Then
                 Return TrySetKeyValue(key, Nothing)
@@ -886,7 +886,7 @@ Partial Public Module M_Logging
             'Returns an enumerator that iterates through the collection.
             Return items.GetEnumerator
         End Function
-        Protected Friend Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+        Protected Friend Function GetNonGenericEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             'Returns an enumerator that iterates through the collection.
             Return items.GetEnumerator
         End Function
