@@ -2,7 +2,7 @@ Imports BOM_WO_Compare.BOMHelper
 Imports System.Globalization
 Imports gssComponents.Controls.gssProgressBar
 Imports gssComponents.Utils.gssTools
-Imports gsDataAccess.DataAccessExtensions
+Imports BOM_WO_Compare.DataAccessExtensions
 
 Public Class BOM
     Implements IDisposable

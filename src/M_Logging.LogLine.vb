@@ -1,4 +1,3 @@
-Imports BOM_WO_Compare.M_Logging.Log_Extensions
 
 Partial Public Module M_Logging
     ''' <summary>
