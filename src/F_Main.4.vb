@@ -81,20 +81,19 @@ Partial Public Class F_Main
     Private Sub SetMenuItems()
         Try
             hSysMenu = GetSystemMenu(Handle, False)
-            ' 2048 is MF_SEPARATOR and 0 is MF_STRING. The IDs 5555 and 5556 must match the ones
-            ' tested in WndProc.
-            AppendMenu(hSysMenu, 2048, 0, String.Empty)
-            AppendMenu(hSysMenu, 0, New IntPtr(5555), "Enable Debug")
-            AppendMenu(hSysMenu, 0, New IntPtr(5556), "Disable Debug")
+            ' The item IDs in ptrEnable and ptrDisable are the ones tested in WndProc.
+            AppendMenu(hSysMenu, MenuCommands.MF_SEPARATOR, 0, String.Empty)
+            AppendMenu(hSysMenu, MF_STRING, ptrEnable, "Enable Debug")
+            AppendMenu(hSysMenu, MF_STRING, ptrDisable, "Disable Debug")
 
             If uApp.Debug Then
                 ' A flag of 1 greys an item and 0 enables it, so only the opposite of the current
                 ' debug state is offered.
-                EnableMenuItem(hSysMenu, ptrEnable, 1)
-                EnableMenuItem(hSysMenu, ptrDisable, 0)
+                EnableMenuItem(hSysMenu, ptrEnable, MenuCommands.MF_GRAYED)
+                EnableMenuItem(hSysMenu, ptrDisable, MenuCommands.MF_ENABLED)
             Else
-                EnableMenuItem(hSysMenu, ptrEnable, 0)
-                EnableMenuItem(hSysMenu, ptrDisable, 1)
+                EnableMenuItem(hSysMenu, ptrEnable, MenuCommands.MF_ENABLED)
+                EnableMenuItem(hSysMenu, ptrDisable, MenuCommands.MF_GRAYED)
             End If
 
         Catch ex As Exception
@@ -105,20 +104,20 @@ Partial Public Class F_Main
     Protected Overrides Sub WndProc(ByRef msg As Message)
 
         ' Only WM_SYSCOMMAND (&H112) carries the system-menu item IDs.
-        If msg.Msg = &H112 AndAlso msg.WParam = New IntPtr(5555) Then
+        If msg.Msg = &H112 AndAlso msg.WParam = ptrEnable Then
             uApp.Debug = True
 
-            EnableMenuItem(hSysMenu, ptrEnable, 1)
-            EnableMenuItem(hSysMenu, ptrDisable, 0)
+            EnableMenuItem(hSysMenu, ptrEnable, MenuCommands.MF_GRAYED)
+            EnableMenuItem(hSysMenu, ptrDisable, MenuCommands.MF_ENABLED)
 
             Dim popupMessage As New gssPopupMessage("Debug Enabled", Colors.Colors.MenuTileBlue, Icons.gssIcons.IconImage.Unlock_01, True)
             popupMessage.AddMessage("Debug mode has been enabled", False, "", Nothing, gssPopupMessage.TextType.Normal)
             popupController.AddMessage(popupMessage, False)
-        ElseIf msg.Msg = &H112 AndAlso msg.WParam = New IntPtr(5556) Then
+        ElseIf msg.Msg = &H112 AndAlso msg.WParam = ptrDisable Then
             uApp.Debug = False
 
-            EnableMenuItem(hSysMenu, ptrEnable, 0)
-            EnableMenuItem(hSysMenu, ptrDisable, 1)
+            EnableMenuItem(hSysMenu, ptrEnable, MenuCommands.MF_ENABLED)
+            EnableMenuItem(hSysMenu, ptrDisable, MenuCommands.MF_GRAYED)
 
             Dim popupMessage As New gssPopupMessage("Debug Disabled", Colors.Colors.MenuTileBlue, Icons.gssIcons.IconImage.Lock_01, True)
             popupMessage.AddMessage("Debug mode has been disabled", False, "", Nothing, gssPopupMessage.TextType.Normal)

@@ -123,7 +123,7 @@ Partial Public Class F_Main
 
     Private Async Sub cmdFullReport_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdFullReport.ItemClick
         Dim Notice As New gssPopupMessage("BOM to WO Compare", Colors.Colors.MenuTileBlue, Icons.gssIcons.IconImage.PurchaseOrderNew, True)
-        Notice.AddMessage("Preparing report, please wait...", False, "", Nothing, 0)
+        Notice.AddMessage("Preparing report, please wait...", False, "", Nothing, gssPopupMessage.TextType.Normal)
 
         Dim Progress As New gssProgressBar With {
         .ProgressMode = gssProgressBar.ProgressModes.Marquee,
@@ -156,7 +156,7 @@ Partial Public Class F_Main
 
     Private Async Sub cmdChangesReport_ItemClick(sender As Object, e As ItemClickEventArgs) Handles cmdChangesReport.ItemClick
         Dim Notice As New gssPopupMessage("BOM to WO Compare", Colors.Colors.MenuTileBlue, Icons.gssIcons.IconImage.PurchaseOrderNew, True)
-        Notice.AddMessage("Preparing report, please wait...", False, "", Nothing, 0)
+        Notice.AddMessage("Preparing report, please wait...", False, "", Nothing, gssPopupMessage.TextType.Normal)
 
         Dim Progress As New gssProgressBar With {
         .ProgressMode = gssProgressBar.ProgressModes.Marquee,
