@@ -468,9 +468,8 @@ Public Class gsMenuTheme
             ' gets its default.
             If sThemeValues.Length >= 10 Then
                 Me.ThemeName = sThemeValues(0).Trim
-                Dim s As String = sThemeValues(1).Trim
                 ' -1 marks an ID field that is not an integer.
-                If Not Integer.TryParse(s, Me.ThemeID) Then Me.ThemeID = -1
+                If Not Integer.TryParse(sThemeValues(1).Trim, Me.ThemeID) Then Me.ThemeID = -1
 
                 ' Field 2 is always parsed; a blank one yields Segoe UI 9 pt. The font Clear made
                 ' is released first.

@@ -190,8 +190,7 @@ Partial Public Class F_Main
     Private Sub BOMUpdate(sender As Object, e As BOMUpdateEventArgs) Handles BOM.Update
         'This is called when we get an update on our asynchronous BOM load
         If Me.pnlLoading.InvokeRequired Then
-            Dim d As New BOMUpdate_Del(AddressOf BOMUpdate)
-            Me.pnlLoading.Invoke(d, New Object() {sender, e})
+            Me.pnlLoading.Invoke(New BOMUpdate_Del(AddressOf BOMUpdate), New Object() {sender, e})
         Else
             If e.ShowOrHideLoading = BOMUpdateEventArgs.LoadingVisibility.ShowLoading Then
                 ShowLoading()

@@ -97,8 +97,7 @@ Partial Public Class F_Main
         If HitInfo.HitInfoType <> DevExpress.XtraTreeList.HitInfoType.SelectImage Then Exit Sub
 
         'Get the row
-        Dim tooltipSuccess As Boolean = Me.SetupTooltip(node)
-        If tooltipSuccess Then
+        If Me.SetupTooltip(node) Then
             'Store the node
             _lNode = node
 

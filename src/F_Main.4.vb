@@ -218,15 +218,9 @@ Partial Public Class F_Main
 
         FormHelper.SetupSettingsPanel(Me)
 
-        With Me
-            Dim bIsLoaded = ._bIsLoaded
-
-            ' Initialization runs off the UI thread. The result is written back to the form only
-            ' after the await.
-            bIsLoaded = Await Task.Run(Function() Initialize())
-
-            ._bIsLoaded = bIsLoaded
-        End With
+        ' Initialization runs off the UI thread. The result is written back to the form only
+        ' after the await.
+        _bIsLoaded = Await Task.Run(Function() Initialize())
 
         ApplySettings(Nothing)
 
@@ -291,9 +285,7 @@ Partial Public Class F_Main
             ' load.
             If ex.Message.ToLower.Contains("used by another process") Then
 
-                Dim dialogResult = MsgBox("File could not be opened. If it's open in anothe application, please close it. Try again?", MsgBoxStyle.YesNo, "File in Use")
-
-                If dialogResult = MsgBoxResult.Yes Then
+                If MsgBox("File could not be opened. If it's open in anothe application, please close it. Try again?", MsgBoxStyle.YesNo, "File in Use") = MsgBoxResult.Yes Then
                     LoadBOMWOAsync(BOMPart, Quantity, Job, JobSFX, DateDue)
                 Else
                     HideLoading()

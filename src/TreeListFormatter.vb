@@ -114,8 +114,7 @@ Public Class TreeListFormatter
             Dim lForReturn As New List(Of TreeListNode)
             If beginNode Is Nothing Then
                 For Each beginNodeChild As TreeListNode In tree.Nodes
-                    Dim lSubNodes As List(Of TreeListNode) = AllNodes(tree, beginNodeChild)
-                    lForReturn.AddRange(lSubNodes)
+                    lForReturn.AddRange(AllNodes(tree, beginNodeChild))
                 Next
             Else
                 lForReturn.Add(beginNode)
