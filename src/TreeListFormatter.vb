@@ -257,9 +257,9 @@ Public Class TreeListFormatter
             _tree1.Columns(bfWidth.FieldCode.ToString & "BOM").Width = colSizesBOM.expandWidth / colSizesBOM.colExpand.Count
         Next
         For Each kvp As KeyValuePair(Of String, Integer) In colSizesBOM.colSizeShared
-            If kvp.Key.ToString = "lbl" Then
-                _tree1.Columns(kvp.Key.ToString & "WO").Width = kvp.Value
-                _tree1.Columns(kvp.Key.ToString & "BOM").Width = kvp.Value
+            If kvp.Key = "lbl" Then
+                _tree1.Columns(kvp.Key & "WO").Width = kvp.Value
+                _tree1.Columns(kvp.Key & "BOM").Width = kvp.Value
             End If
         Next
         ' colBlank spans the whole tree width.
@@ -274,9 +274,9 @@ Public Class TreeListFormatter
             _tree2.Columns(bfWidth.FieldCode.ToString & "BOM").Width = colSizesWO.expandWidth / colSizesWO.colExpand.Count
         Next
         For Each kvp As KeyValuePair(Of String, Integer) In colSizesWO.colSizeShared
-            If kvp.Key.ToString = "lbl" Then
-                _tree2.Columns(kvp.Key.ToString & "WO").Width = kvp.Value
-                _tree2.Columns(kvp.Key.ToString & "BOM").Width = kvp.Value
+            If kvp.Key = "lbl" Then
+                _tree2.Columns(kvp.Key & "WO").Width = kvp.Value
+                _tree2.Columns(kvp.Key & "BOM").Width = kvp.Value
             End If
         Next
         _tree2.Columns("colBlank").Width = colSizesWO.totalWidth
