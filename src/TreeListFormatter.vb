@@ -143,13 +143,13 @@ Public Class TreeListFormatter
             ' Both header panels are offset by _tree1's level width.
             _form.pnlColumnHeaderBOM.Location = New System.Drawing.Point(_tree1.TreeLevelWidth, 0)
             _form.pnlColumnHeaderWO.Location = New System.Drawing.Point(_tree1.TreeLevelWidth, 0)
-            Dim d As New Dictionary(Of gssPanel, gssTreeList)
+            Dim dHeaderTrees As New Dictionary(Of gssPanel, gssTreeList)
             Dim iHeaderHt As Integer = If(My.Settings.showColumns, iHeaderHtExpanded, iHeaderHtCollapsed)
-            ' Only the BOM tree's layout fills d, so other layouts get no header labels.
+            ' Only the BOM tree's layout fills dHeaderTrees, so other layouts get no header labels.
             Select Case _tree1.TreeLayout
                 Case BOMLayouts.Layouts.DualDetailBOM
-                    d.Add(_form.pnlColumnHeaderWO, _tree2) 'Key=Panel, Value=TreeList
-                    d.Add(_form.pnlColumnHeaderBOM, _tree1)
+                    dHeaderTrees.Add(_form.pnlColumnHeaderWO, _tree2) 'Key=Panel, Value=TreeList
+                    dHeaderTrees.Add(_form.pnlColumnHeaderBOM, _tree1)
                     _form.pnlSplitMain.PanelVisibility = SplitPanelVisibility.Both
                     _form.pnlHeaderBOMContainer.Height = iHeaderHt
                     _form.pnlHeaderWOContainer.Height = iHeaderHt
@@ -160,7 +160,7 @@ Public Class TreeListFormatter
             ' do not stack labels.
             ClearColumnHeaders()
             If My.Settings.showColumns = True Then
-                For Each v As KeyValuePair(Of gssPanel, gssTreeList) In d
+                For Each v As KeyValuePair(Of gssPanel, gssTreeList) In dHeaderTrees
                     v.Key.Parent.Height = iHeaderHt
                     Dim dBestWidth As New Dictionary(Of Integer, Integer)
                     dBestWidth.Add(0, 10)
@@ -287,10 +287,10 @@ Public Class TreeListFormatter
     End Sub
 
     Private Function CalcBestWidth(column As TreeListColumn, tree As gssTreeList) As Double
-        Dim iSpecalAddBestWidth As Integer = 0
+        Dim iSpecialAddBestWidth As Integer = 0
         ' Adds 3 px per level beyond the first to the first column for indentation. Example:
         ' MaxLevel 5 adds 12.
-        If column.ColumnIndex = 0 Then iSpecalAddBestWidth += (_bom.MaxLevel - 1) * 3
+        If column.ColumnIndex = 0 Then iSpecialAddBestWidth += (_bom.MaxLevel - 1) * 3
         Dim op As New TreeListOperationColumnBestWidth(tree, column)
         tree.ViewInfo.GInfo.AddGraphics(Nothing)
         Try
@@ -300,7 +300,7 @@ Public Class TreeListFormatter
             ' Released in Finally, so the graphics are freed even when the iteration throws.
             tree.ViewInfo.GInfo.ReleaseGraphics()
         End Try
-        Return op.BestWidth + iSpecalAddBestWidth
+        Return op.BestWidth + iSpecialAddBestWidth
     End Function
 
     Friend Sub setHeight()
@@ -337,33 +337,33 @@ Public Class TreeListFormatter
     End Sub
 
     Friend Sub ExpandDifferences()
-        Dim lNodesBOM As List(Of TreeListNode) = AllNodes(_tree2)
-        Dim lNodesWO As List(Of TreeListNode) = AllNodes(_tree1)
+        Dim lNodesWO As List(Of TreeListNode) = AllNodes(_tree2)
+        Dim lNodesBOM As List(Of TreeListNode) = AllNodes(_tree1)
 
         ' Suppresses the expand handlers during the bulk changes. Heights and layout are
         ' refreshed once at the end.
         _bCheckChanging = True
 
         Dim lChangedIndex As New List(Of Integer)
-        For iCounter As Integer = 0 To lNodesBOM.Count - 1
+        For iCounter As Integer = 0 To lNodesWO.Count - 1
             ' The lookup uses _tree2's NodeID. Because the trees are paired by position, index
             ' i applies to both lists.
-            If _bom.Node(lNodesBOM(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
+            If _bom.Node(lNodesWO(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
         Next
 
         _tree1.CollapseAll()
         _tree2.CollapseAll()
 
         For Each iNodeIdx As Integer In lChangedIndex
-            lNodesBOM(iNodeIdx).Expanded = True
             lNodesWO(iNodeIdx).Expanded = True
+            lNodesBOM(iNodeIdx).Expanded = True
             ' Ancestors are expanded so the changed node is reachable.
-            Dim nParent As TreeListNode = lNodesBOM(iNodeIdx).ParentNode
+            Dim nParent As TreeListNode = lNodesWO(iNodeIdx).ParentNode
             Do Until nParent Is Nothing
                 nParent.Expanded = True
                 nParent = nParent.ParentNode
             Loop
-            nParent = lNodesWO(iNodeIdx).ParentNode
+            nParent = lNodesBOM(iNodeIdx).ParentNode
             Do Until nParent Is Nothing
                 nParent.Expanded = True
                 nParent = nParent.ParentNode
@@ -377,27 +377,27 @@ Public Class TreeListFormatter
     End Sub
 
     Friend Sub ApplyVisibility()
-        Dim lNodesBOM As List(Of TreeListNode) = AllNodes(_tree2)
-        Dim lNodesWO As List(Of TreeListNode) = AllNodes(_tree1)
+        Dim lNodesWO As List(Of TreeListNode) = AllNodes(_tree2)
+        Dim lNodesBOM As List(Of TreeListNode) = AllNodes(_tree1)
 
         _bCheckChanging = True
 
         Dim lChangedIndex As New List(Of Integer)
         Dim lMaterialIndex As New List(Of Integer)
 
-        For iCounter As Integer = 0 To lNodesBOM.Count - 1
+        For iCounter As Integer = 0 To lNodesWO.Count - 1
 
             ' With showDifferences off, every row counts as changed. With MaterialOnly off,
             ' every row counts as material.
             If My.Settings.showDifferences Then
-                If _bom.Node(lNodesBOM(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
+                If _bom.Node(lNodesWO(iCounter)("NodeID")).HasDifferences Then lChangedIndex.Add(iCounter)
             Else
                 lChangedIndex.Add(iCounter)
             End If
 
             If My.Settings.MaterialOnly Then
                 ' An LMO value of "m", in any case, marks a material row.
-                If _bom.Node(lNodesBOM(iCounter)("NodeID")).PropertiesPreferred(BOMHelper.FieldCols.LMO).ToString.ToLower = "m" Then
+                If _bom.Node(lNodesWO(iCounter)("NodeID")).PropertiesPreferred(BOMHelper.FieldCols.LMO).ToString.ToLower = "m" Then
                     lMaterialIndex.Add(iCounter)
                 End If
             Else
@@ -410,24 +410,24 @@ Public Class TreeListFormatter
 
         ' Everything is hidden first, then matching rows and their whole ancestor chains are
         ' shown and expanded.
-        For iIdx As Integer = 0 To lNodesBOM.Count - 1
-            lNodesBOM(iIdx).Visible = False
+        For iIdx As Integer = 0 To lNodesWO.Count - 1
             lNodesWO(iIdx).Visible = False
+            lNodesBOM(iIdx).Visible = False
         Next
 
-        For i As Integer = 0 To lNodesBOM.Count - 1
+        For i As Integer = 0 To lNodesWO.Count - 1
             If lChangedIndex.Contains(i) AndAlso lMaterialIndex.Contains(i) Then
-                lNodesBOM(i).Expanded = True
-                lNodesBOM(i).Visible = True
                 lNodesWO(i).Expanded = True
                 lNodesWO(i).Visible = True
-                Dim nParent As TreeListNode = lNodesBOM(i).ParentNode
+                lNodesBOM(i).Expanded = True
+                lNodesBOM(i).Visible = True
+                Dim nParent As TreeListNode = lNodesWO(i).ParentNode
                 Do Until nParent Is Nothing
                     nParent.Visible = True
                     nParent.Expanded = True
                     nParent = nParent.ParentNode
                 Loop
-                nParent = lNodesWO(i).ParentNode
+                nParent = lNodesBOM(i).ParentNode
                 Do Until nParent Is Nothing
                     nParent.Visible = True
                     nParent.Expanded = True
@@ -476,7 +476,7 @@ Public Class TreeListFormatter
         End If
     End Sub
 
-    Private Sub scrollForward(sender As Object, e As MouseEventArgs) Handles _tree2.MouseWheel, _tree1.MouseWheel
+    Private Sub treeList_MouseWheel(sender As Object, e As MouseEventArgs) Handles _tree2.MouseWheel, _tree1.MouseWheel
         If My.Settings.lockScrolls Then
             If sender Is _tree1 Then
                 ' Delta is positive when the wheel turns away from the user, so subtracting it
@@ -502,29 +502,29 @@ Public Class TreeListFormatter
         _tree2.TopVisibleNodePixel = _tree1.TopVisibleNodePixel
     End Sub
 
-    Private Function GetTreeColumnSizes(gssTreeList As gssTreeList, widthOffset As Integer, Optional targetWidth As Integer = -1) As ColumnSizeObject
+    Private Function GetTreeColumnSizes(tree As gssTreeList, widthOffset As Integer, Optional targetWidth As Integer = -1) As ColumnSizeObject
         Dim colList As New ColumnSizeObject
-        For Each col As TreeListColumn In gssTreeList.Columns
+        For Each col As TreeListColumn In tree.Columns
             If col.Visible Then
-                Dim colIdx As String = TrimEndString(TrimEndString(col.FieldName, "WO"), "BOM")
-                Dim bf As BOMField = BOMFields.GetFieldByString(colIdx)
+                Dim fieldName As String = TrimEndString(TrimEndString(col.FieldName, "WO"), "BOM")
+                Dim bf As BOMField = BOMFields.GetFieldByString(fieldName)
                 If Not bf Is Nothing Then
                     If Not bf.ExpandToFill Then
                         ' Columns that resolve to the same BOMField share one entry and keep
                         ' the larger best width, so the WO and BOM twins end up equally wide.
                         If colList.colSizes.ContainsKey(bf) Then
-                            colList.colSizes(bf) = Math.Max(colList.colSizes(bf), CalcBestWidth(col, gssTreeList))
+                            colList.colSizes(bf) = Math.Max(colList.colSizes(bf), CalcBestWidth(col, tree))
                         Else
-                            colList.colSizes.Add(bf, CalcBestWidth(col, gssTreeList))
+                            colList.colSizes.Add(bf, CalcBestWidth(col, tree))
                         End If
                     Else
                         If Not colList.colExpand.Contains(bf) Then colList.colExpand.Add(bf)
                     End If
                 Else
-                    If colList.colSizeShared.ContainsKey(colIdx) Then
-                        colList.colSizeShared(colIdx) = Math.Max(colList.colSizeShared(colIdx), CalcBestWidth(col, gssTreeList))
+                    If colList.colSizeShared.ContainsKey(fieldName) Then
+                        colList.colSizeShared(fieldName) = Math.Max(colList.colSizeShared(fieldName), CalcBestWidth(col, tree))
                     Else
-                        colList.colSizeShared.Add(colIdx, CalcBestWidth(col, gssTreeList))
+                        colList.colSizeShared.Add(fieldName, CalcBestWidth(col, tree))
                     End If
                 End If
             End If
