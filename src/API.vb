@@ -419,7 +419,7 @@ Public Class gsMenuTheme
     Private Shared Function GetFontByString(ByVal sFont As String) As Font
         Dim sFontName As String = "Segoe UI"
         Dim sngFontSize As Single = 9
-        Dim FontSyle As FontStyle = FontStyle.Regular
+        Dim fntStyle As FontStyle = FontStyle.Regular
         Dim fntUnit As GraphicsUnit = GraphicsUnit.Point
         Dim fontCharSet As Byte
         Dim fntVertical As Boolean
@@ -434,25 +434,25 @@ Public Class gsMenuTheme
             sFont = Replace(sFont, "Font:", vbNullString)
             Dim sProp() As String = M_VBHelper.Split(sFont, ",")
             For Each item As String In sProp
-                Dim sFont2() As String = M_VBHelper.Split(Trim(item), "=")
-                If sFont2.GetUpperBound(0) > 0 Then
-                    If sFont2(0) = "Name" Then
-                        sFontName = sFont2(1)
-                    ElseIf sFont2(0) = "Size" Then
+                Dim sKeyValue() As String = M_VBHelper.Split(Trim(item), "=")
+                If sKeyValue.GetUpperBound(0) > 0 Then
+                    If sKeyValue(0) = "Name" Then
+                        sFontName = sKeyValue(1)
+                    ElseIf sKeyValue(0) = "Size" Then
                         ' CSng, CInt, CByte and CBool throw on text they cannot convert. Nothing
                         ' here catches that, so a bad value aborts the constructor.
-                        sngFontSize = CSng(sFont2(1))
-                    ElseIf sFont2(0) = "Units" Then
-                        fntUnit = CInt(sFont2(1))
-                    ElseIf sFont2(0) = "GdiCharSet" Then
-                        fontCharSet = CByte(sFont2(1))
-                    ElseIf sFont2(0) = "GdiVerticalFont" Then
-                        fntVertical = CBool(sFont2(1))
+                        sngFontSize = CSng(sKeyValue(1))
+                    ElseIf sKeyValue(0) = "Units" Then
+                        fntUnit = CInt(sKeyValue(1))
+                    ElseIf sKeyValue(0) = "GdiCharSet" Then
+                        fontCharSet = CByte(sKeyValue(1))
+                    ElseIf sKeyValue(0) = "GdiVerticalFont" Then
+                        fntVertical = CBool(sKeyValue(1))
                     End If
                 End If
             Next
         End If
-        Return New Font(sFontName, sngFontSize, FontSyle, fntUnit, fontCharSet, fntVertical)
+        Return New Font(sFontName, sngFontSize, fntStyle, fntUnit, fontCharSet, fntVertical)
     End Function
 
     Private Sub PopulateFromString(ByVal sThemeString As String)
@@ -649,9 +649,9 @@ Public Class gsMenuTheme
                     control.BackColor = FieldBackColor.Color
                     control.ForeColor = FieldForeColor.Color
                     'Colors für einige bereits vorhandene Einträge
-                    For Each dr As ListViewItem In DirectCast(control, ListView).Items
-                        dr.BackColor = FieldBackColor.Color
-                        dr.ForeColor = FieldForeColor.Color
+                    For Each lvi As ListViewItem In DirectCast(control, ListView).Items
+                        lvi.BackColor = FieldBackColor.Color
+                        lvi.ForeColor = FieldForeColor.Color
                     Next
                 End With
             Case GetType(DataGridView) : With DirectCast(control, DataGridView)

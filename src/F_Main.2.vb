@@ -476,7 +476,7 @@ Partial Public Class F_Main
         End If
     End Sub
 
-    Private Sub treeListXML_Click(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles treeListBOM.Click, treeListWO.Click
+    Private Sub treeList_Click(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles treeListBOM.Click, treeListWO.Click
         'Show the right click
         If e.Button = Windows.Forms.MouseButtons.Right Then
             Me.mnuRightClick.ShowPopup(Cursor.Position)

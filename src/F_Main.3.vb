@@ -191,17 +191,17 @@ Partial Public Class F_Main
         Dim bomHasPartNoValue As Boolean = Not gssTools.IsNullOrNothing(row(FieldCols.PartNo.ToString & "BOM"))
         Dim woHasPartNoValue As Boolean = Not gssTools.IsNullOrNothing(row(FieldCols.PartNo.ToString & "WO"))
 
-        Dim tempRtnFields As New Queue(Of Object)
+        Dim fieldColumns As New Queue(Of Object)
         ' collect the caption and the WO and BOM column of each field shown in the tooltip
         For Each fieldItem As BOMField In BOMFields.Fields.Values
             If fieldItem.TooltipVisibility Then
                 ' Index 0 is the caption with ": " added, 1 the WO column and 2 the BOM column; a
                 ' field code PartNo gives "PartNoWO" and "PartNoBOM".
-                tempRtnFields.Enqueue(New String() {fieldItem.Caption & ": ", fieldItem.FieldCode.ToString & "WO", fieldItem.FieldCode.ToString & "BOM"})
+                fieldColumns.Enqueue(New String() {fieldItem.Caption & ": ", fieldItem.FieldCode.ToString & "WO", fieldItem.FieldCode.ToString & "BOM"})
             End If
         Next
 
-        For Each col In tempRtnFields
+        For Each col In fieldColumns
 
             ' The branch is chosen from the runtime type of the WO value, so a null WO date sends
             ' both sides through the plain text branch.

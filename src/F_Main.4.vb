@@ -31,13 +31,13 @@ Partial Public Class F_Main
         Loop Until (newHwnds.Count <> hwnds.Count) OrElse counter >= 250
 
         If hwnds.Count < newHwnds.Count Then
-            For Each y As Process In newHwnds
+            For Each proc As Process In newHwnds
                 ' Each scan makes new Process objects, so windows are matched by process ID.
-                If Not hwnds.Exists(Function(p) p.Id = y.Id) Then
-                    FlashWindow(FindWindow(vbNullString, y.MainWindowTitle), enuFlashOptions.FLASHW_ALL, 5)
+                If Not hwnds.Exists(Function(p) p.Id = proc.Id) Then
+                    FlashWindow(FindWindow(vbNullString, proc.MainWindowTitle), enuFlashOptions.FLASHW_ALL, 5)
                     ' The pauses give the new window time to take focus before SendKeys types into
                     ' whichever window is in front.
-                    SetForegroundWindow(FindWindow(vbNullString, y.MainWindowTitle))
+                    SetForegroundWindow(FindWindow(vbNullString, proc.MainWindowTitle))
                     Thread.Sleep(100)
                     Application.DoEvents()
                     SendKeys.SendWait(Job)

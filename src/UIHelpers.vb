@@ -138,7 +138,7 @@ Friend Module M_FlashWindow
         ' Reading Handle creates the window handle if the form has none yet.
         FlashWindow(frmForm.Handle, FlashWindowInfoFlags, intFlashTimes)
     End Sub
-    Public Sub FlashWindow(intPtr As IntPtr, FlashWindowInfoFlags As enuFlashOptions, Optional ByVal intFlashTimes As UInteger = 5)
+    Public Sub FlashWindow(hWnd As IntPtr, FlashWindowInfoFlags As enuFlashOptions, Optional ByVal intFlashTimes As UInteger = 5)
         Dim pFlashWindowInfo As M_FlashWindow.FlashWindowInfo
         With pFlashWindowInfo
             ' FlashWindowEx needs cbSize to match the structure size.
@@ -146,7 +146,7 @@ Friend Module M_FlashWindow
             .dwFlags = FlashWindowInfoFlags
             ' Zero makes the flash rate the cursor blink rate.
             .dwTimeout = 0
-            .hwnd = intPtr
+            .hwnd = hWnd
             .uCount = intFlashTimes
         End With
         FlashWindowEx(pFlashWindowInfo)

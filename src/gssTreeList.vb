@@ -181,16 +181,16 @@ Public Class gssTreeList
 
 
         ' tarik garis border bila perlu
-        Dim tempColor As Color = Me.GetCellBGColor(e.Node, sender.Columns(BOMHelper.FieldCols.PartNo.ToString & "BOM"))
+        Dim borderColor As Color = Me.GetCellBGColor(e.Node, sender.Columns(BOMHelper.FieldCols.PartNo.ToString & "BOM"))
 
         If CellHasBorder(e.Column, Border.Top) Then
-            e.Graphics.DrawLine(New Pen(tempColor), rect.X, rect.Y, rect.X + rect.Width, rect.Y)
+            e.Graphics.DrawLine(New Pen(borderColor), rect.X, rect.Y, rect.X + rect.Width, rect.Y)
         End If
         If CellHasBorder(e.Column, Border.Bottom) Then
-            e.Graphics.DrawLine(New Pen(tempColor), rect.X, rect.Y + rect.Height - 1, rect.X + rect.Width, rect.Y + rect.Height - 1)
+            e.Graphics.DrawLine(New Pen(borderColor), rect.X, rect.Y + rect.Height - 1, rect.X + rect.Width, rect.Y + rect.Height - 1)
         End If
         If CellHasBorder(e.Column, Border.Right) Then
-            e.Graphics.DrawLine(New Pen(tempColor), rect.X + rect.Width - 1, rect.Y, rect.X + rect.Width - 1, rect.Y + rect.Height - 1)
+            e.Graphics.DrawLine(New Pen(borderColor), rect.X + rect.Width - 1, rect.Y, rect.X + rect.Width - 1, rect.Y + rect.Height - 1)
         End If
 
         ' GetCellFont makes a new font for every cell, released once the cell is drawn.
@@ -467,23 +467,23 @@ Public Class gssTreeList
         End If
     End Function
 
-    Private Function CellHasBorder(cell As TreeListColumn, borderType As Border) As Boolean
+    Private Function CellHasBorder(column As TreeListColumn, borderType As Border) As Boolean
         Select Case borderType
             Case Border.Bottom
                 ' With one row the single row gets both the top and the bottom border.
-                If cell.RowIndex + 1 = _iNumRows Then
+                If column.RowIndex + 1 = _iNumRows Then
                     Return True
                 End If
             Case Border.Top
-                If cell.RowIndex = 0 Then
+                If column.RowIndex = 0 Then
                     Return True
                 End If
             Case Border.Right
-                If cell.RowIndex = _iNumRows Then
+                If column.RowIndex = _iNumRows Then
                     Return False
                 End If
                 ' Right borders come from the layout's list of visible indexes.
-                Return LayoutOpt.RightColumn(Me.TreeLayout).Contains(cell.VisibleIndex)
+                Return LayoutOpt.RightColumn(Me.TreeLayout).Contains(column.VisibleIndex)
         End Select
 
         Return False
