@@ -190,8 +190,7 @@ Partial Public Class F_Main
     Private Sub BOMUpdate(sender As Object, e As BOMUpdateEventArgs) Handles BOM.Update
         'This is called when we get an update on our asynchronous BOM load
         If Me.pnlLoading.InvokeRequired Then
-            Dim d As New BOMUpdate_Del(AddressOf BOMUpdate)
-            Me.pnlLoading.Invoke(d, New Object() {sender, e})
+            Me.pnlLoading.Invoke(New BOMUpdate_Del(AddressOf BOMUpdate), New Object() {sender, e})
         Else
             If e.ShowOrHideLoading = BOMUpdateEventArgs.LoadingVisibility.ShowLoading Then
                 ShowLoading()
@@ -477,7 +476,7 @@ Partial Public Class F_Main
         End If
     End Sub
 
-    Private Sub treeListXML_Click(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles treeListBOM.Click, treeListWO.Click
+    Private Sub treeList_Click(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles treeListBOM.Click, treeListWO.Click
         'Show the right click
         If e.Button = Windows.Forms.MouseButtons.Right Then
             Me.mnuRightClick.ShowPopup(Cursor.Position)
