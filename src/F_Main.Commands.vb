@@ -10,7 +10,6 @@ Imports DevExpress.XtraBars
 Imports BOM_WO_Compare.M_Main
 Imports BOM_WO_Compare.M_BIR
 Imports BOM_WO_Compare.BOMHelper
-Imports BOM_WO_Compare.M_Common
 
 Partial Public Class F_Main
     Inherits gssComponents.Forms.gssXtraForm

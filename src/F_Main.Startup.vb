@@ -20,7 +20,7 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.BandedGrid
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraGrid.Views.Grid.ViewInfo
-Imports BOM_WO_Compare.BOMCompareFields
+Imports BOM_WO_Compare.BOMFields
 Imports System.Threading
 Imports DevExpress.LookAndFeel
 Imports DevExpress.Skins
