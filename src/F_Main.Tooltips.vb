@@ -183,11 +183,6 @@ Partial Public Class F_Main
         '2 - caption of the field
         Dim items As New Queue(Of Object)
 
-        Dim lineBOM_TopTitle As New gssTooltipItem With {.Text = "From BOM", .LeftIndent = 10, _
-                                                       .Font = gssFonts.fontEmphasis, .GrayedOut = False}
-        Dim lineWO_TopTitle As New gssTooltipItem With {.Text = "From Job", .LeftIndent = 10, _
-                                                        .Font = gssFonts.fontEmphasis, .GrayedOut = False}
-
         Dim bomHasPartNoValue As Boolean = Not gssTools.IsNullOrNothing(row(FieldCols.PartNo.ToString & "BOM"))
         Dim woHasPartNoValue As Boolean = Not gssTools.IsNullOrNothing(row(FieldCols.PartNo.ToString & "WO"))
 
@@ -237,11 +232,6 @@ Partial Public Class F_Main
 
         BOM_ITEMS.Add(New gssTooltipItem With {.Text = "From BOM", .LeftIndent = 0, .Font = gssFonts.fontSubtitle})
         WO_ITEMS.Add(New gssTooltipItem With {.Text = "From WO", .LeftIndent = 0, .Font = gssFonts.fontSubtitle})
-
-        Dim base As New Font("Segoe UI", 8.25, FontStyle.Regular)
-        Dim bullet As New Font("Segoe UI", 8.25, FontStyle.Regular)
-
-
 
         For Each line As Object In items
             Dim woGssTooltipLine As gssTooltipItem = DirectCast(line(0), gssTooltipItem)
