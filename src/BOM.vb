@@ -23,7 +23,6 @@ Public Class BOM
     Private _sLocation As String = ""
     Private _maxLevel As Integer = 0
     Private _iNextID As Integer = -1
-    Private _iNextNodeID As Integer = -1
     Private _lockID As New Object
     Private _dtDataTable As DataTable
     Private _nodes As New Dictionary(Of Integer, BOMNode)
