@@ -108,73 +108,73 @@ Module BOMColor
 
 
     ''' <summary>
-    ''' The Not_WO properties read the Not_BOM members of ThemeColor, and the Not_BOM properties
-    ''' further down read the Not_XML members. Keep this pairing if either side is renamed.
+    ''' The Not_WO colours mark a BOM line that the job lacks. Each reads the ThemeColor member
+    ''' of the same name.
     ''' </summary>
     Friend ReadOnly Property Not_WO_Title As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_BOM_Title
+            Return ColorDictionary(uApp.ThemeName).Not_WO_Title
         End Get
     End Property
     Friend ReadOnly Property Not_WO_Data As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_BOM_Data
+            Return ColorDictionary(uApp.ThemeName).Not_WO_Data
         End Get
     End Property
     Friend ReadOnly Property Not_WO_Title_Sel As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_BOM_Title_Sel
+            Return ColorDictionary(uApp.ThemeName).Not_WO_Title_Sel
         End Get
     End Property
     Friend ReadOnly Property Not_WO_Data_Sel As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_BOM_Data_Sel
+            Return ColorDictionary(uApp.ThemeName).Not_WO_Data_Sel
         End Get
     End Property
     Friend ReadOnly Property Not_WO_Source As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_BOM_Source
+            Return ColorDictionary(uApp.ThemeName).Not_WO_Source
         End Get
     End Property
 
     Friend ReadOnly Property Not_WO_Source_Sel As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_BOM_Source_Sel
+            Return ColorDictionary(uApp.ThemeName).Not_WO_Source_Sel
         End Get
     End Property
 
     ''' <summary>
-    ''' Each of these reads a Not_XML member of ThemeColor.
+    ''' The Not_BOM colours mark a job line that the BOM lacks. Each reads the ThemeColor member of the same name.
     ''' </summary>
     Friend ReadOnly Property Not_BOM_Title As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_XML_Title
+            Return ColorDictionary(uApp.ThemeName).Not_BOM_Title
         End Get
     End Property
     Friend ReadOnly Property Not_BOM_Data As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_XML_Data
+            Return ColorDictionary(uApp.ThemeName).Not_BOM_Data
         End Get
     End Property
     Friend ReadOnly Property Not_BOM_Title_Sel As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_XML_Title_Sel
+            Return ColorDictionary(uApp.ThemeName).Not_BOM_Title_Sel
         End Get
     End Property
     Friend ReadOnly Property Not_BOM_Data_Sel As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_XML_Data_Sel
+            Return ColorDictionary(uApp.ThemeName).Not_BOM_Data_Sel
         End Get
     End Property
     Friend ReadOnly Property Not_BOM_Source As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_XML_Source
+            Return ColorDictionary(uApp.ThemeName).Not_BOM_Source
         End Get
     End Property
 
     Friend ReadOnly Property Not_BOM_Source_Sel As Color
         Get
-            Return ColorDictionary(uApp.ThemeName).Not_XML_Source_Sel
+            Return ColorDictionary(uApp.ThemeName).Not_BOM_Source_Sel
         End Get
     End Property
 

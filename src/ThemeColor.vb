@@ -1,5 +1,5 @@
 ''' <summary>
-''' Colour set for the comparison view. Four row states (Same, NotBOM, NotXML, Diff) each have
+''' Colour set for the comparison view. Four row states (Same, NotWO, NotBOM, Diff) each have
 ''' title, data and source colours in normal and selected forms.
 ''' </summary>
 Public Class ThemeColor
@@ -13,19 +13,19 @@ Public Class ThemeColor
     Private _SameSource As Color
     Private _SameSourceSel As Color
 
+    Private _NotWOTitle As Color
+    Private _NotWOData As Color
+    Private _NotWOTitleSel As Color
+    Private _NotWODataSel As Color
+    Private _NotWOSource As Color
+    Private _NotWOSourceSel As Color
+
     Private _NotBOMTitle As Color
     Private _NotBOMData As Color
     Private _NotBOMTitleSel As Color
     Private _NotBOMDataSel As Color
     Private _NotBOMSource As Color
     Private _NotBOMSourceSel As Color
-
-    Private _NotXMLTitle As Color
-    Private _NotXMLData As Color
-    Private _NotXMLTitleSel As Color
-    Private _NotXMLDataSel As Color
-    Private _NotXMLSource As Color
-    Private _NotXMLSourceSel As Color
 
     Private _DiffTitle As Color
     Private _DiffData As Color
@@ -84,6 +84,37 @@ Public Class ThemeColor
         End Get
     End Property
 
+    ReadOnly Property Not_WO_Title As Color
+        Get
+            Return _NotWOTitle
+        End Get
+    End Property
+    ReadOnly Property Not_WO_Data As Color
+        Get
+            Return _NotWOData
+        End Get
+    End Property
+    ReadOnly Property Not_WO_Title_Sel As Color
+        Get
+            Return _NotWOTitleSel
+        End Get
+    End Property
+    ReadOnly Property Not_WO_Data_Sel As Color
+        Get
+            Return _NotWODataSel
+        End Get
+    End Property
+    ReadOnly Property Not_WO_Source As Color
+        Get
+            Return _NotWOSource
+        End Get
+    End Property
+    ReadOnly Property Not_WO_Source_Sel As Color
+        Get
+            Return _NotWOSourceSel
+        End Get
+    End Property
+
     ReadOnly Property Not_BOM_Title As Color
         Get
             Return _NotBOMTitle
@@ -112,37 +143,6 @@ Public Class ThemeColor
     ReadOnly Property Not_BOM_Source_Sel As Color
         Get
             Return _NotBOMSourceSel
-        End Get
-    End Property
-
-    ReadOnly Property Not_XML_Title As Color
-        Get
-            Return _NotXMLTitle
-        End Get
-    End Property
-    ReadOnly Property Not_XML_Data As Color
-        Get
-            Return _NotXMLData
-        End Get
-    End Property
-    ReadOnly Property Not_XML_Title_Sel As Color
-        Get
-            Return _NotXMLTitleSel
-        End Get
-    End Property
-    ReadOnly Property Not_XML_Data_Sel As Color
-        Get
-            Return _NotXMLDataSel
-        End Get
-    End Property
-    ReadOnly Property Not_XML_Source As Color
-        Get
-            Return _NotXMLSource
-        End Get
-    End Property
-    ReadOnly Property Not_XML_Source_Sel As Color
-        Get
-            Return _NotXMLSourceSel
         End Get
     End Property
 
@@ -191,8 +191,8 @@ Public Class ThemeColor
     ''' </summary>
     Sub New(ByVal Header As Color, ByVal ControlColor As Color,
             ByVal SameTitle As Color, ByVal SameData As Color, ByVal SameTitleSel As Color, ByVal SameDataSel As Color, ByVal SameSource As Color, ByVal SameSourceSel As Color,
+            ByVal NotWOTitle As Color, ByVal NotWOData As Color, ByVal NotWOTitleSel As Color, ByVal NotWODataSel As Color, ByVal NotWOSource As Color, ByVal NotWOSourceSel As Color,
             ByVal NotBOMTitle As Color, ByVal NotBOMData As Color, ByVal NotBOMTitleSel As Color, ByVal NotBOMDataSel As Color, ByVal NotBOMSource As Color, ByVal NotBOMSourceSel As Color,
-            ByVal NotXMLTitle As Color, ByVal NotXMLData As Color, ByVal NotXMLTitleSel As Color, ByVal NotXMLDataSel As Color, ByVal NotXMLSource As Color, ByVal NotXMLSourceSel As Color,
             ByVal DiffTitle As Color, ByVal DiffData As Color, ByVal DiffTitleSel As Color, ByVal DiffDataSel As Color, ByVal DiffSource As Color, ByVal DiffSourceSel As Color, Optional ByVal HasBorder As Boolean = False)
         _Header = Header
         _Control = ControlColor
@@ -207,19 +207,19 @@ Public Class ThemeColor
         _SameSource = SameSource
         _SameSourceSel = SameSourceSel
 
+        _NotWOTitle = NotWOTitle
+        _NotWOData = NotWOData
+        _NotWOTitleSel = NotWOTitleSel
+        _NotWODataSel = NotWODataSel
+        _NotWOSource = NotWOSource
+        _NotWOSourceSel = NotWOSourceSel
+
         _NotBOMTitle = NotBOMTitle
         _NotBOMData = NotBOMData
         _NotBOMTitleSel = NotBOMTitleSel
         _NotBOMDataSel = NotBOMDataSel
         _NotBOMSource = NotBOMSource
         _NotBOMSourceSel = NotBOMSourceSel
-
-        _NotXMLTitle = NotXMLTitle
-        _NotXMLData = NotXMLData
-        _NotXMLTitleSel = NotXMLTitleSel
-        _NotXMLDataSel = NotXMLDataSel
-        _NotXMLSource = NotXMLSource
-        _NotXMLSourceSel = NotXMLSourceSel
 
         _DiffTitle = DiffTitle
         _DiffData = DiffData
