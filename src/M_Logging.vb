@@ -1525,7 +1525,7 @@ Public Module M_Logging
         End Sub
         Public Property Item(ByVal index As Integer) As LogLineParameter Implements IList(Of LogLineParameter).Item
             Get
-                Return Me.items.AsReadOnly()(index)
+                Return Me.items(index)
             End Get
             Set(value As LogLineParameter)
                 If Not Me.IsCommittedException() Then
